@@ -920,7 +920,7 @@ Partial Public Class ExplorerForm
             'create a delegate if we have a LoadingFileForm
             '-----------------------------------------------
             If Not m_LoadFileForm Is Nothing Then
-                UpdateStatus = AddressOf m_LoadFileForm.StatusDisplay
+                UpdateStatus = m_LoadFileForm.StatusDisplay
             End If
 
             'If the .OPT file has XML formatting, read and parse the OPT file

@@ -510,18 +510,18 @@ Partial Public Class ExplorerForm
         Try
             If undoObj Is Nothing Then Exit Sub
             If undoObj.UndoAction = UndoObject.UndoActionType.UNDODELETE Then
-                If TypeOf undoObj.a Is Constraint Then
-                    Dim con As Constraint = CType(undoObj.a, Constraint)
+                If TypeOf undoObj.UndoObject Is Constraint Then
+                    Dim con As Constraint = CType(undoObj.UndoObject, Constraint)
                     m_ProblemDefn.Constraints.Add(con)
                     AddObjectToTree(con)
                     AddObjectToListView(con)
-                ElseIf TypeOf undoObj.a Is Objective Then
-                    Dim objective As Objective = CType(undoObj.a, Objective)
+                ElseIf TypeOf undoObj.UndoObject Is Objective Then
+                    Dim objective As Objective = CType(undoObj.UndoObject, Objective)
                     m_ProblemDefn.Objectives.Add(objective)
                     AddObjectToTree(objective)
                     AddObjectToListView(objective)
-                ElseIf TypeOf undoObj.a Is SuggestedSolution Then
-                    Dim solution As SuggestedSolution = CType(undoObj.a, SuggestedSolution)
+                ElseIf TypeOf undoObj.UndoObject Is SuggestedSolution Then
+                    Dim solution As SuggestedSolution = CType(undoObj.UndoObject, SuggestedSolution)
                     m_ProblemDefn.SuggestedSolutions.Add(solution)
                     ' A restored suggested solution is not added to the tree. The grid is
                     ' refreshed only when the suggestions node is current.
@@ -531,16 +531,16 @@ Partial Public Class ExplorerForm
                 End If
             ElseIf undoObj.UndoAction = UndoObject.UndoActionType.UNDOMODIFY Then
 
-                If TypeOf undoObj.a Is DecisionVariable Then
-                    Dim var As DecisionVariable = CType(undoObj.a, DecisionVariable)
+                If TypeOf undoObj.UndoObject Is DecisionVariable Then
+                    Dim var As DecisionVariable = CType(undoObj.UndoObject, DecisionVariable)
                     ' SetEqual copies the snapshot values into the existing object, so the tree
                     ' nodes and list rows that refer to it stay valid.
                     var.SetEqual(CType(undoObj.Snapshot, DecisionVariable))
                     If m_currentEditorObject Is var Then
                         m_VariableEditor.EditVariable(var)
                     End If
-                ElseIf TypeOf undoObj.a Is DecisionVariableCollection Then
-                    Dim lockedvars As DecisionVariableCollection = CType(undoObj.a, DecisionVariableCollection)
+                ElseIf TypeOf undoObj.UndoObject Is DecisionVariableCollection Then
+                    Dim lockedvars As DecisionVariableCollection = CType(undoObj.UndoObject, DecisionVariableCollection)
                     Dim vars As DecisionVariableCollection = CType(undoObj.Snapshot, DecisionVariableCollection)
                     Dim i As Integer
                     ' Entries are paired by position, and only pairs whose VarID match are
@@ -558,8 +558,8 @@ Partial Public Class ExplorerForm
                         UpdateObjectInTree(var)
                         UpdateObjectInListView(var)
                     Next
-                ElseIf TypeOf undoObj.a Is Constraint Then
-                    Dim con As Constraint = CType(undoObj.a, Constraint)
+                ElseIf TypeOf undoObj.UndoObject Is Constraint Then
+                    Dim con As Constraint = CType(undoObj.UndoObject, Constraint)
                     ' If the constraint was deleted after it was changed, the snapshot object
                     ' itself goes back into the problem instead.
                     If m_ProblemDefn.ConstraintExists(con) Then
@@ -573,8 +573,8 @@ Partial Public Class ExplorerForm
                         AddObjectToTree(con)
                         AddObjectToListView(con)
                     End If
-                ElseIf TypeOf undoObj.a Is Objective Then
-                    Dim objective As Objective = CType(undoObj.a, Objective)
+                ElseIf TypeOf undoObj.UndoObject Is Objective Then
+                    Dim objective As Objective = CType(undoObj.UndoObject, Objective)
                     If m_ProblemDefn.ObjectiveExists(objective) Then
                         objective.SetEqual(CType(undoObj.Snapshot, Objective))
                         If m_currentEditorObject Is objective Then
@@ -586,8 +586,8 @@ Partial Public Class ExplorerForm
                         AddObjectToTree(objective)
                         AddObjectToListView(objective)
                     End If
-                ElseIf TypeOf undoObj.a Is SuggestedSolution Then
-                    Dim solution As SuggestedSolution = CType(undoObj.a, SuggestedSolution)
+                ElseIf TypeOf undoObj.UndoObject Is SuggestedSolution Then
+                    Dim solution As SuggestedSolution = CType(undoObj.UndoObject, SuggestedSolution)
                     If m_ProblemDefn.SuggestedSolutionExists(solution) Then
                         solution.SetEqual(CType(undoObj.Snapshot, SuggestedSolution))
                         If m_currentEditorObject Is solution Then
@@ -601,8 +601,8 @@ Partial Public Class ExplorerForm
                     End If
                 End If
                 ' This refreshes the object recorded in the entry, for every type handled above.
-                UpdateObjectInTree(undoObj.a)
-                UpdateObjectInListView(undoObj.a)
+                UpdateObjectInTree(undoObj.UndoObject)
+                UpdateObjectInListView(undoObj.UndoObject)
             End If
         Catch ex As Exception
             OptQuestEx.ShowException(ex)

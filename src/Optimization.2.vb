@@ -90,6 +90,10 @@ Public Class OptSummary
 	Protected m_EndTime As DateTime
 	Protected m_TotalSimulationTime As TimeSpan
 
+	Public Sub New(ByVal opt As Optimization)
+		Me.m_Opt = opt
+	End Sub
+
 	Public Sub SetOptStartTime()
 		Me.m_StartTime = DateTime.Now
 	End Sub

@@ -247,7 +247,7 @@ Public Class Options
     ''' </summary>
     Protected Overridable ReadOnly Property MyStrings() As String
         Get
-            Return "Qualavan.OptQuestNETApp.OptionsStrings"
+            Return "QualaVan.OptQuestNETApp.OptionsStrings"
         End Get
     End Property
 

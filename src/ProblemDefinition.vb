@@ -451,6 +451,7 @@ Imports QualaVan.OptQuestNET
                     Exit For
                 End If
             Next
+            If i = OutputVars.Count Then OutputVars.Add(ov)
             Return ov
         Catch ex As Exception
             OptQuestEx.ShowException(ex)

@@ -46,7 +46,7 @@ Public Class RecentFileClass
     Public Shared Sub Add(ByVal filePath As String)
 
         ' Empty paths are ignored and leave the list as it is.
-        If filePath.Length = 0 Then Return
+        If String.IsNullOrEmpty(filePath) Then Return
         If _RecentFile Is Nothing Then _RecentFile = New ArrayList
         _RecentFile.Insert(0, filePath)
 

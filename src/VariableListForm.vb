@@ -224,11 +224,11 @@ Public Class VariableListForm
 
 #Region " Protected class methods "
 
-    Public Overridable Sub AddVariableToList(ByVal [var] As QualaVan.OptQuestNET.DecisionVariable)
+    Public Overridable Sub AddVariableToList(ByVal [var] As DecisionVariable)
 
     End Sub
 
-    Public Sub UpdateVariableInList(ByVal [var] As QualaVan.OptQuestNET.DecisionVariable)
+    Public Sub UpdateVariableInList(ByVal [var] As DecisionVariable)
 
         Dim DataRow As DataRow
 
@@ -340,7 +340,7 @@ Public Class VariableListForm
     ''' </summary>
     ''' <param name="row">Data row to be filled</param>
     ''' <param name="var">Decision variable</param>
-    Protected Overridable Sub FillRow(ByVal row As DataRow, ByVal [var] As QualaVan.OptQuestNET.DecisionVariable)
+    Protected Overridable Sub FillRow(ByVal row As DataRow, ByVal [var] As DecisionVariable)
 
         Dim Res As New Resources.ResourceManager(Me.MyStrings, Me.GetType.Assembly)
 
