@@ -68,6 +68,10 @@ Public Class ArenaExplorerForm
 		Return New ArenaOptionsForm(Me)
 	End Function
 
+	Protected Overrides Function CreateSuggestedSolutionsForm() As SuggestedSolutionsForm
+		Return New ArenaSuggestedSolutionsForm(Me)
+	End Function
+
 	Protected Overrides Function CreateSolutionEditor() As SolutionEditorForm
 		Return New ArenaSolutionEditorForm(Me)
 	End Function

@@ -61,7 +61,7 @@ Public Class ArenaSelectArrayElementForm
                     If Me._var.SimulationVar.ArrayType = SimulationVariable.ArenaVarElementType.ARRAY Then
                         Me.NumDim2.Value = 1
                     Else
-                        Me.NumDim2.Value = Me._var.SimulationVar.Dim1
+                        Me.NumDim2.Value = Me._var.SimulationVar.Dim2
                     End If
                 End If
             Else
@@ -84,7 +84,7 @@ Public Class ArenaSelectArrayElementForm
                     If Me._outvar.SimulationOutput.ArrayType = SimulationOutput.ArenaOutElementType.ARRAY Then
                         Me.NumDim2.Value = 1
                     Else
-                        Me.NumDim2.Value = Me._outvar.SimulationOutput.Dim1
+                        Me.NumDim2.Value = Me._outvar.SimulationOutput.Dim2
                     End If
                 End If
             End If

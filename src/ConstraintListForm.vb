@@ -441,7 +441,7 @@ Public Class ConstraintListForm
             For i = 0 To m_GridData.Rows.Count - 1
                 Dim row As DataRow = m_GridData.Rows(i)
                 Dim constraint As Constraint = CType(row.Item(TagColumn), Constraint)
-                Dim include As Boolean = CType(ConstraintListGrid.Item(ConstraintListGrid.Row, IncludeColumn), Boolean)
+                Dim include As Boolean = CType(row.Item(IncludeColumn), Boolean)
                 If include AndAlso (Not constraint.ValidExpression) Then
                     Dim resLoader As ResourceManager = _
                      New System.Resources.ResourceManager(MyStrings, Me.GetType.Assembly)

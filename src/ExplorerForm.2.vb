@@ -56,6 +56,10 @@ Partial Public Class ExplorerForm
         Return New OptionsForm(Me)
     End Function
 
+    Protected Overridable Function CreateSuggestedSolutionsForm() As SuggestedSolutionsForm
+        Return New SuggestedSolutionsForm(Me)
+    End Function
+
     Protected Overridable Function CreateSolutionEditor() As SolutionEditorForm
         Return New SolutionEditorForm(Me)
     End Function
@@ -138,6 +142,7 @@ Partial Public Class ExplorerForm
 
             ' Set the minimum form size
             m_minChildWidth = 460
+            ResizeForms()
 
             ' Connect to the simulator
             ' (And get DemoVersion property)
@@ -267,7 +272,7 @@ Partial Public Class ExplorerForm
             TreeView1.Nodes.Add(ParentNode)
             NewExplorerNode = New ExplorerNode
             NewExplorerNode.Node = ParentNode
-            NewExplorerNode.NodeForm = New SuggestedSolutionsForm(Me)
+            NewExplorerNode.NodeForm = CreateSuggestedSolutionsForm()
             m_SuggestionsNodeIndex = m_Explorer.Add(NewExplorerNode)
 
             ParentNode = New TreeNode(RM.GetString("STR_OPTIONSNODE"))

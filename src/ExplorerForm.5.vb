@@ -17,6 +17,115 @@ Partial Public Class ExplorerForm
 
 #Region " Windows Form Designer generated code "
 
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container
+        Me.MenuNew = New MenuItem("&New", Nothing, Shortcut.CtrlN)
+        Me.MenuOpen = New MenuItem("&Open...", Nothing, Shortcut.CtrlO)
+        Me.MenuSeparator1 = New MenuItem("-")
+        Me.MenuSave = New MenuItem("&Save", Nothing, Shortcut.CtrlS)
+        Me.MenuSaveAs = New MenuItem("Save &As...")
+        Me.MenuSeparator2 = New MenuItem("-")
+        Me.MenuPrint = New MenuItem("&Print...", Nothing, Shortcut.CtrlP)
+        Me.MenuSeparator3 = New MenuItem("-")
+        Me.MenuRecentFile1 = New MenuItem
+        Me.MenuRecentFile2 = New MenuItem
+        Me.MenuRecentFile3 = New MenuItem
+        Me.MenuRecentFile4 = New MenuItem
+        Me.MenuItem3 = New MenuItem("-")
+        Me.MenuClose = New MenuItem("E&xit")
+        Me.MenuFile = New MenuItem("&File", New MenuItem() {Me.MenuNew, Me.MenuOpen, Me.MenuSeparator1, Me.MenuSave, Me.MenuSaveAs, _
+            Me.MenuSeparator2, Me.MenuPrint, Me.MenuSeparator3, Me.MenuRecentFile1, Me.MenuRecentFile2, Me.MenuRecentFile3, _
+            Me.MenuRecentFile4, Me.MenuItem3, Me.MenuClose})
+        Me.MenuCut = New MenuItem("Cu&t")
+        Me.MenuCopy = New MenuItem("&Copy")
+        Me.MenuPaste = New MenuItem("&Paste")
+        Me.MenuEdit = New MenuItem("&Edit", New MenuItem() {Me.MenuCut, Me.MenuCopy, Me.MenuPaste})
+        Me.MenuVeiwDecVars = New MenuItem
+        Me.MenuViewOutVars = New MenuItem
+        Me.MenuViewConstraints = New MenuItem
+        Me.MenuViewObjectives = New MenuItem
+        Me.MenuViewOptions = New MenuItem
+        Me.MenuViewSuggSol = New MenuItem("Suggested Solutions")
+        Me.MenuViewSolutions = New MenuItem
+        Me.MenuView = New MenuItem("&View", New MenuItem() {Me.MenuVeiwDecVars, Me.MenuViewOutVars, Me.MenuViewConstraints, _
+            Me.MenuViewObjectives, Me.MenuViewOptions, Me.MenuViewSuggSol, Me.MenuViewSolutions})
+        Me.MenuAddConstraint = New MenuItem("&Constraint")
+        Me.MenuAddObjective = New MenuItem("&Objective")
+        Me.MenuAddSuggSolution = New MenuItem("&Suggested Solution")
+        Me.MenuAdd = New MenuItem("&Add", New MenuItem() {Me.MenuAddConstraint, Me.MenuAddObjective, Me.MenuAddSuggSolution})
+        Me.MenuStartOpt = New MenuItem("&Start Optimization", Nothing, Shortcut.F5)
+        Me.MenuStopOpt = New MenuItem("S&top Optimization")
+        Me.MenuStartAdvOpt = New MenuItem("&Refine Solutions")
+        Me.MenuRun = New MenuItem("&Run", New MenuItem() {Me.MenuStartOpt, Me.MenuStopOpt, Me.MenuStartAdvOpt})
+        Me.MenuHelpTopics = New MenuItem("Help &Topics")
+        Me.MenuHelpContents = New MenuItem("&Contents")
+        Me.MenuSeparator4 = New MenuItem("-")
+        Me.MenuAbout = New MenuItem("&About...")
+        Me.MenuHelp = New MenuItem("&Help", New MenuItem() {Me.MenuHelpTopics, Me.MenuHelpContents, Me.MenuSeparator4, Me.MenuAbout})
+        Me.MainMenu = New MainMenu(New MenuItem() {Me.MenuFile, Me.MenuEdit, Me.MenuView, Me.MenuAdd, Me.MenuRun, Me.MenuHelp})
+        Me.UndoItem1 = New MenuItem
+        Me.UndoItem2 = New MenuItem
+        Me.UndoItem3 = New MenuItem
+        Me.UndoItem4 = New MenuItem
+        Me.UndoItem5 = New MenuItem
+        Me.UndoItem6 = New MenuItem
+        Me.UndoItem7 = New MenuItem
+        Me.UndoItem8 = New MenuItem
+        Me.UndoItem9 = New MenuItem
+        Me.UndoItem10 = New MenuItem
+        Me.UndoContextMenu = New ContextMenu(New MenuItem() {Me.UndoItem1, Me.UndoItem2, Me.UndoItem3, Me.UndoItem4, Me.UndoItem5, _
+            Me.UndoItem6, Me.UndoItem7, Me.UndoItem8, Me.UndoItem9, Me.UndoItem10})
+        Me.MenuItemExpand = New MenuItem("&Expand")
+        Me.MenuItemCollapse = New MenuItem("&Collapse")
+        Me.MenuItemAddNew = New MenuItem("&Add New")
+        Me.MenuItemDelete = New MenuItem("&Delete")
+        Me.TreeContextMenu = New ContextMenu(New MenuItem() {Me.MenuItemExpand, Me.MenuItemCollapse, Me.MenuItemAddNew, Me.MenuItemDelete})
+        ' Missing art: both image lists hold blank placeholder images.
+        Me.ImageListToolBar = New ImageList(Me.components)
+        Me.ImageList1 = New ImageList(Me.components)
+        For i As Integer = 0 To 10
+            Me.ImageListToolBar.Images.Add(New Bitmap(16, 16))
+        Next
+        Me.ImageList1.Images.Add(New Bitmap(16, 16))
+        Me.NewButton = New ToolBarButton With {.ImageIndex = 0, .ToolTipText = "New"}
+        Me.OpenButton = New ToolBarButton With {.ImageIndex = 1, .ToolTipText = "Open"}
+        Me.SaveButton = New ToolBarButton With {.ImageIndex = 2, .ToolTipText = "Save"}
+        Me.Separator1 = New ToolBarButton With {.Style = ToolBarButtonStyle.Separator}
+        Me.CutButton = New ToolBarButton With {.ImageIndex = 3, .ToolTipText = "Cut"}
+        Me.CopyButton = New ToolBarButton With {.ImageIndex = 4, .ToolTipText = "Copy"}
+        Me.PasteButton = New ToolBarButton With {.ImageIndex = 5, .ToolTipText = "Paste"}
+        Me.Separator2 = New ToolBarButton With {.Style = ToolBarButtonStyle.Separator}
+        Me.UndoButton = New ToolBarButton With {.ImageIndex = 6, .ToolTipText = "Undo", _
+            .Style = ToolBarButtonStyle.DropDownButton, .DropDownMenu = Me.UndoContextMenu}
+        Me.Separator3 = New ToolBarButton With {.Style = ToolBarButtonStyle.Separator}
+        Me.StartOptButton = New ToolBarButton With {.ImageIndex = 7, .ToolTipText = "Start Optimization"}
+        Me.StopOptButton = New ToolBarButton With {.ImageIndex = 8, .ToolTipText = "Stop Optimization"}
+        Me.AdvOptButton = New ToolBarButton With {.ImageIndex = 9, .ToolTipText = "Refine Solutions"}
+        Me.Separator4 = New ToolBarButton With {.Style = ToolBarButtonStyle.Separator}
+        Me.HelpBarButton = New ToolBarButton With {.ImageIndex = 10, .ToolTipText = "Help"}
+        Me.ToolBarMain = New ToolBar With {.Appearance = ToolBarAppearance.Flat, .DropDownArrows = True, _
+            .ImageList = Me.ImageListToolBar, .ShowToolTips = True}
+        Me.ToolBarMain.Buttons.AddRange(New ToolBarButton() {Me.NewButton, Me.OpenButton, Me.SaveButton, Me.Separator1, _
+            Me.CutButton, Me.CopyButton, Me.PasteButton, Me.Separator2, Me.UndoButton, Me.Separator3, _
+            Me.StartOptButton, Me.StopOptButton, Me.AdvOptButton, Me.Separator4, Me.HelpBarButton})
+        ' Left of the MDI client: Panel1 (margin), TreeView1, Splitter1; Panel2 is a rule along the
+        ' bottom. ResizeForms takes the child width from Splitter1's right edge and the height below
+        ' the toolbar less 5 pixels, which the bottom rule and the client's border use up.
+        Me.Panel1 = New Panel With {.Dock = DockStyle.Left, .Width = 2}
+        Me.Panel2 = New Panel With {.Dock = DockStyle.Bottom, .Height = 1}
+        Me.TreeView1 = New TreeView With {.Dock = DockStyle.Left, .Width = 220, .HideSelection = False, _
+            .ContextMenu = Me.TreeContextMenu, .ImageList = Me.ImageList1}
+        Me.Splitter1 = New Splitter With {.Dock = DockStyle.Left, .Width = 3, .MinSize = 100}
+        Me.ToolTip1 = New ToolTip(Me.components)
+        Me.SuspendLayout()
+        Me.ClientSize = New Size(900, 640)
+        Me.Controls.AddRange(New Control() {Me.Splitter1, Me.TreeView1, Me.Panel1, Me.Panel2, Me.ToolBarMain})
+        Me.IsMdiContainer = True
+        Me.Menu = Me.MainMenu
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+    End Sub
+
 #End Region
 
 #Region " Variables, Constants and Enumerations"
@@ -367,7 +476,7 @@ Partial Public Class ExplorerForm
 #End Region
 
 #Region "Cut Copy and Paste Event Handlers"
-    Private Sub Cut()
+    Private Sub Cut() Handles MenuCut.Click
         Try
             ' Copy runs first, so the cleared text is on the clipboard. A grid cell is cleared by
             ' pasting an empty string into it.
@@ -382,7 +491,7 @@ Partial Public Class ExplorerForm
             OptQuestEx.ShowException(ex)
         End Try
     End Sub
-    Private Sub Copy()
+    Private Sub Copy() Handles MenuCopy.Click
         Try
             Dim form As Form = Me.ActiveMdiChild
             If TypeOf form.ActiveControl Is C1TrueDBGrid Then
@@ -415,7 +524,7 @@ Partial Public Class ExplorerForm
             OptQuestEx.ShowException(ex)
         End Try
     End Sub
-    Private Sub Paste()
+    Private Sub Paste() Handles MenuPaste.Click
         Try
             Dim form As Form = Me.ActiveMdiChild
             Dim iData As IDataObject = Clipboard.GetDataObject()

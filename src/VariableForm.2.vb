@@ -250,7 +250,7 @@ Partial Public Class VariableForm : Inherits System.Windows.Forms.Form
         CheckBounds()
     End Sub
 
-    Private Sub Radio_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ContinuousRadio.CheckedChanged, DiscreteRadio.CheckedChanged, IntegerRadio.CheckedChanged, BinaryRadio.CheckedChanged, PermutationRadio.CheckedChanged
+    Private Sub Radio_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ContinuousRadio.CheckedChanged, DiscreteRadio.CheckedChanged, IntegerRadio.CheckedChanged, BinaryRadio.CheckedChanged, PermutationRadio.CheckedChanged, DesignRadio.CheckedChanged
         ' CheckedChanged fires for both the radio being cleared and the one being set, so this
         ' runs twice per switch. The order matters: values are reformatted, then bounds are
         ' forced by type, and only then validated.

@@ -14,12 +14,8 @@ Public Module TestSupport
     Public ReadOnly Messages As New List(Of String)
     Private m_answer As DialogResult = DialogResult.OK
 
-    Private Function FindRoot() As String
-        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until Directory.Exists(Path.Combine(dir, "stubs"))
-            dir = Path.GetDirectoryName(dir.TrimEnd(Path.DirectorySeparatorChar))
-        Loop
-        Return dir
+    Private Function FindRoot(<System.Runtime.CompilerServices.CallerFilePath> Optional ByVal source As String = "") As String
+        Return Path.GetDirectoryName(Path.GetDirectoryName(source))
     End Function
 
     ''' <summary>A file in the host stand-in's folder (its sample models).</summary>

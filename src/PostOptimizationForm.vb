@@ -1,0 +1,32 @@
+' SHELL: to be completed (lead placeholder so the build compiles)
+Public Class PostOptimizationForm
+    Inherits System.Windows.Forms.Form
+
+    Protected m_parent As ExplorerForm
+
+    Public Sub New(ByVal parent As ExplorerForm, ByVal problem As ProblemDefinition, ByVal opt As Optimization)
+        MyBase.New()
+        m_parent = parent
+    End Sub
+
+    Protected WithEvents BtnUpdateModel As New Button
+    Protected Overridable Sub InitForm()
+    End Sub
+    Public Sub DisableMoreSolutions()
+    End Sub
+    Public Sub RefreshBestSolutions()
+    End Sub
+
+    Protected Overridable ReadOnly Property MyStrings() As String
+        Get
+            Return "QualaVan.OptQuestNETApp.PostOptimizationFormStrings"
+        End Get
+    End Property
+
+    Public Sub ResizeForm(ByVal size As Size)
+        Me.Size = size
+    End Sub
+
+    Public Sub Print()
+    End Sub
+End Class
