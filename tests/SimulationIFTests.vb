@@ -11,15 +11,15 @@ Public Class SimulationIFTests
         Return sim
     End Function
 
-    ''' <summary>Loads the model, includes every control and response, and returns a trial runner.</summary>
+    ''' <summary>Loads the model, includes what may be included (not whole arrays), and returns a trial runner.</summary>
     Private Shared Function Trials(ByVal p As ProblemDefinition, ByVal sim As SimulationIF) As Func(Of Double, Integer, Double())
         sim.LoadModelData()
         For Each v As DecisionVariable In p.DecisionVars
-            v.Included = True
+            v.Included = v.AllowInclude
             v.OptQuestVar = New COptQuestContinuousVariable(v.Name, v.LowerBound, v.UpperBound)
         Next
         For Each o As OutputVariable In p.OutputVars
-            o.Included = True
+            o.Included = o.SimulationOutput.AllowInclude
             o.OptQuestVar = New COptQuestUserControlledVariable(o.Name)
         Next
         sim.SimulationInit()
