@@ -1,28 +1,26 @@
-' SHELL: to be completed (lead placeholder so the build compiles)
+''' <summary>
+''' MDI child form on the Optimization node while the best solutions get additional replications.
+''' </summary>
 Public Class AddReplicationsForm
-    Inherits System.Windows.Forms.Form
-
-    Protected m_parent As ExplorerForm
-
-    Public Sub New(ByVal parent As ExplorerForm, ByVal opt As Optimization)
-        MyBase.New()
-        m_parent = parent
-    End Sub
+    Inherits RefineProgressForm
 
     Public Delegate Sub UpdateDisplay()
-    Public Sub ReplicationsComplete()
+
+    ''' <summary>
+    ''' Lists the opt.ReplicationSolutionCount best solutions and hooks the form on the run.
+    ''' </summary>
+    Public Sub New(ByVal parent As ExplorerForm, ByVal opt As Optimization)
+        MyBase.New(parent, opt, opt.ReplicationSolutionCount)
+        opt.ReplicationDisplaySubroutine = AddressOf DisplayReplication
     End Sub
 
-    Protected Overridable ReadOnly Property MyStrings() As String
+    Protected Overrides ReadOnly Property MyStrings() As String
         Get
             Return "QualaVan.OptQuestNETApp.AddReplicationsFormStrings"
         End Get
     End Property
 
-    Public Sub ResizeForm(ByVal size As Size)
-        Me.Size = size
-    End Sub
-
-    Public Sub Print()
+    Public Sub ReplicationsComplete()
+        DisplayComplete()
     End Sub
 End Class

@@ -126,7 +126,6 @@ Partial Class AdvancedOptimizationForm
         Me.NumMaxReps.Name = "NumMaxReps"
         Me.NumMaxReps.Size = New System.Drawing.Size(48, 21)
         Me.NumMaxReps.TabIndex = 3
-        Me.NumMaxReps.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         Me.NumMaxReps.ThousandsSeparator = True
         Me.NumMaxReps.Value = New Decimal(New Integer() {5, 0, 0, 0})
         '
@@ -191,7 +190,6 @@ Partial Class AdvancedOptimizationForm
         Me.NumRepSolutions.Name = "NumRepSolutions"
         Me.NumRepSolutions.Size = New System.Drawing.Size(48, 21)
         Me.NumRepSolutions.TabIndex = 4
-        Me.NumRepSolutions.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         Me.NumRepSolutions.ThousandsSeparator = True
         Me.NumRepSolutions.Value = New Decimal(New Integer() {NUMROWS, 0, 0, 0})
         '
@@ -221,7 +219,6 @@ Partial Class AdvancedOptimizationForm
         Me.NumRSSolCount.Name = "NumRSSolCount"
         Me.NumRSSolCount.Size = New System.Drawing.Size(45, 21)
         Me.NumRSSolCount.TabIndex = 7
-        Me.NumRSSolCount.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         Me.NumRSSolCount.ThousandsSeparator = True
         Me.NumRSSolCount.Value = New Decimal(New Integer() {NUMROWS, 0, 0, 0})
         '
@@ -243,7 +240,6 @@ Partial Class AdvancedOptimizationForm
         Me.NumRSReps.Name = "NumRSReps"
         Me.NumRSReps.Size = New System.Drawing.Size(45, 21)
         Me.NumRSReps.TabIndex = 6
-        Me.NumRSReps.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         Me.NumRSReps.ThousandsSeparator = True
         Me.NumRSReps.Value = New Decimal(New Integer() {20, 0, 0, 0})
         '

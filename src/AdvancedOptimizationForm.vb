@@ -39,16 +39,16 @@ Public Class AdvancedOptimizationForm
         Try
             Dim N As Integer
             Dim iz As Double
-            ' Capped at the completed iterations so the defaults never ask for more solutions than
-            ' exist.
+            ' Capped at the completed iterations, but kept within each box's Minimum (a box refuses
+            ' a value outside its range).
             N = System.Math.Min(NUMROWS, m_opt.GetNumberofCompletedIterations)
-            Me.NumRepSolutions.Value = N
+            Me.NumRepSolutions.Value = System.Math.Max(N, NumRepSolutions.Minimum)
             ' Index 2 is "95%" in the designer's item list, so reordering the items changes this
             ' default.
             ComboProb.SelectedIndex = 2
-            Me.NumRSSolCount.Value = N
+            Me.NumRSSolCount.Value = System.Math.Max(N, NumRSSolCount.Minimum)
             ' Rank and select defaults to 10 more replications than the optimization's maximum.
-            Me.NumRSReps.Value = m_opt.GetMaximumReplications + 10
+            Me.NumRSReps.Value = System.Math.Min(m_opt.GetMaximumReplications + 10, NumRSReps.Maximum)
             iz = DefaultIndifferenceZone()
             ' Values under 1 get six decimals so a small zone such as 0.00001 is not shown as
             ' 0.00.
@@ -63,13 +63,15 @@ Public Class AdvancedOptimizationForm
     End Sub
     ''' <summary>
     ''' Default indifference zone is 10% of the gap between the two best objective values, e.g. 50
-    ''' and 48 give 0.2. When they are equal it falls back to 1% of the best value, and when that is
-    ''' not positive, to 0.00001. On an exception it shows the error and returns 0.
+    ''' and 48 give 0.2. When they are equal (or there is only one) it falls back to 1% of the best
+    ''' value, and when that is not positive, to 0.00001. On an exception it shows the error and
+    ''' returns 0.
     ''' </summary>
     Protected Function DefaultIndifferenceZone() As Double
         Try
             Dim best As COptQuestSolution = m_opt.GetNthBestSolution(1)
             Dim sec As COptQuestSolution = m_opt.GetNthBestSolution(2)
+            If sec Is Nothing Then sec = best
             Dim bestval, secval, iz As Double
             bestval = best.GetObjectiveValue
             secval = sec.GetObjectiveValue
@@ -161,20 +163,20 @@ Public Class AdvancedOptimizationForm
         End Try
     End Sub
     Private Sub NumMaxReps_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles NumMaxReps.KeyPress
-        If Char.IsDigit(e.KeyChar) = False Then : e.Handled = True : End If
+        If Char.IsDigit(e.KeyChar) = False AndAlso Not Char.IsControl(e.KeyChar) Then : e.Handled = True : End If
     End Sub
     Private Sub NumRepSolutions_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles NumRepSolutions.KeyPress
-        If Char.IsDigit(e.KeyChar) = False Then : e.Handled = True : End If
+        If Char.IsDigit(e.KeyChar) = False AndAlso Not Char.IsControl(e.KeyChar) Then : e.Handled = True : End If
     End Sub
     Private Sub NumRSReps_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles NumRSReps.KeyPress
-        If Char.IsDigit(e.KeyChar) = False Then : e.Handled = True : End If
+        If Char.IsDigit(e.KeyChar) = False AndAlso Not Char.IsControl(e.KeyChar) Then : e.Handled = True : End If
     End Sub
     Private Sub NumRSSolCount_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles NumRSSolCount.KeyPress
-        If Char.IsDigit(e.KeyChar) = False Then : e.Handled = True : End If
+        If Char.IsDigit(e.KeyChar) = False AndAlso Not Char.IsControl(e.KeyChar) Then : e.Handled = True : End If
     End Sub
 
     Private Sub IZone_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles IZone.KeyPress
-        If Char.IsDigit(e.KeyChar) = False Then
+        If Char.IsDigit(e.KeyChar) = False AndAlso Not Char.IsControl(e.KeyChar) Then
             ' Both "." and "," pass so either decimal mark can be typed.
             If CStr(e.KeyChar) = "." Then Return
             If CStr(e.KeyChar) = "," Then Return

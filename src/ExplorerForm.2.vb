@@ -142,7 +142,6 @@ Partial Public Class ExplorerForm
 
             ' Set the minimum form size
             m_minChildWidth = 460
-            ResizeForms()
 
             ' Connect to the simulator
             ' (And get DemoVersion property)

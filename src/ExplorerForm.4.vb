@@ -711,12 +711,18 @@ Partial Public Class ExplorerForm
                 Else
                     EnableMenusAndToolbar(ExplorerState.EXP_INITIALIZING)
                     m_ProblemDefn.ClearModifiedStatus()
+                    m_LoadFileForm.Close()
+                    m_LoadFileForm = Nothing
                     m_StartUpForm = New StartUpForm(Me)
+                    m_StartUpForm.DemoVersion = m_simIF.DemoVersion
                     m_StartUpForm.Show()
                 End If
             Else
                 EnableMenusAndToolbar(ExplorerState.EXP_INITIALIZING)
+                m_LoadFileForm.Close()
+                m_LoadFileForm = Nothing
                 m_StartUpForm = New StartUpForm(Me)
+                m_StartUpForm.DemoVersion = m_simIF.DemoVersion
                 m_StartUpForm.Show()
             End If
 
@@ -789,6 +795,7 @@ Partial Public Class ExplorerForm
             '-------------------
             If Not (m_StartUpForm Is Nothing) Then
                 m_StartUpForm.Close()
+                m_StartUpForm = Nothing
                 Application.DoEvents()
             End If
 
@@ -840,7 +847,10 @@ Partial Public Class ExplorerForm
             Else
 
                 EnableMenusAndToolbar(ExplorerState.EXP_INITIALIZING)
+                m_LoadFileForm.Close()
+                m_LoadFileForm = Nothing
                 m_StartUpForm = New StartUpForm(Me)
+                m_StartUpForm.DemoVersion = m_simIF.DemoVersion
                 m_StartUpForm.Show()
             End If
 

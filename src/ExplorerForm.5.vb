@@ -45,7 +45,7 @@ Partial Public Class ExplorerForm
         Me.MenuViewConstraints = New MenuItem
         Me.MenuViewObjectives = New MenuItem
         Me.MenuViewOptions = New MenuItem
-        Me.MenuViewSuggSol = New MenuItem("Suggested Solutions")
+        Me.MenuViewSuggSol = New MenuItem("&Suggested Solutions")
         Me.MenuViewSolutions = New MenuItem
         Me.MenuView = New MenuItem("&View", New MenuItem() {Me.MenuVeiwDecVars, Me.MenuViewOutVars, Me.MenuViewConstraints, _
             Me.MenuViewObjectives, Me.MenuViewOptions, Me.MenuViewSuggSol, Me.MenuViewSolutions})
@@ -53,7 +53,7 @@ Partial Public Class ExplorerForm
         Me.MenuAddObjective = New MenuItem("&Objective")
         Me.MenuAddSuggSolution = New MenuItem("&Suggested Solution")
         Me.MenuAdd = New MenuItem("&Add", New MenuItem() {Me.MenuAddConstraint, Me.MenuAddObjective, Me.MenuAddSuggSolution})
-        Me.MenuStartOpt = New MenuItem("&Start Optimization", Nothing, Shortcut.F5)
+        Me.MenuStartOpt = New MenuItem("&Start Optimization")
         Me.MenuStopOpt = New MenuItem("S&top Optimization")
         Me.MenuStartAdvOpt = New MenuItem("&Refine Solutions")
         Me.MenuRun = New MenuItem("&Run", New MenuItem() {Me.MenuStartOpt, Me.MenuStopOpt, Me.MenuStartAdvOpt})
@@ -103,7 +103,7 @@ Partial Public Class ExplorerForm
         Me.AdvOptButton = New ToolBarButton With {.ImageIndex = 9, .ToolTipText = "Refine Solutions"}
         Me.Separator4 = New ToolBarButton With {.Style = ToolBarButtonStyle.Separator}
         Me.HelpBarButton = New ToolBarButton With {.ImageIndex = 10, .ToolTipText = "Help"}
-        Me.ToolBarMain = New ToolBar With {.Appearance = ToolBarAppearance.Flat, .DropDownArrows = True, _
+        Me.ToolBarMain = New ToolBar With {.DropDownArrows = True, _
             .ImageList = Me.ImageListToolBar, .ShowToolTips = True}
         Me.ToolBarMain.Buttons.AddRange(New ToolBarButton() {Me.NewButton, Me.OpenButton, Me.SaveButton, Me.Separator1, _
             Me.CutButton, Me.CopyButton, Me.PasteButton, Me.Separator2, Me.UndoButton, Me.Separator3, _

@@ -135,6 +135,8 @@ Public Class Optimization
         End Get
         Set(ByVal Value As Boolean)
             _userStoppedOpt = Value
+            _simIF.StopOpt = Value
+            If Value Then StopOptimization()
         End Set
     End Property
 
@@ -1406,6 +1408,7 @@ Public Class Optimization
 
         Try
             _optState = OptState.OPT_COMPLETE
+            _simIF.StopOpt = False
             _terminationReason = GetTerminationReason()
             _terminationText = ""
             If _terminationReason = 5 Then
@@ -1426,6 +1429,7 @@ Public Class Optimization
     Public Sub RunMoreIterations(ByVal numIterations As Integer)
         Try
             _optState = OptState.OPT_RUNNING
+            _userStoppedOpt = False
 
             If Not (_UpdateStatus Is Nothing) Then
                 _UpdateStatus.Invoke()

@@ -115,7 +115,6 @@ Partial Public Class OptionsForm
         Me.NumCIPct.Name = "NumCIPct"
         Me.NumCIPct.Size = New System.Drawing.Size(60, 21)
         Me.NumCIPct.TabIndex = 22
-        Me.NumCIPct.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         Me.NumCIPct.Value = New Decimal(New Integer() {10, 0, 0, 0})
         '
         'NumMaxReps
@@ -126,7 +125,6 @@ Partial Public Class OptionsForm
         Me.NumMaxReps.Name = "NumMaxReps"
         Me.NumMaxReps.Size = New System.Drawing.Size(60, 21)
         Me.NumMaxReps.TabIndex = 21
-        Me.NumMaxReps.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         Me.NumMaxReps.ThousandsSeparator = True
         Me.NumMaxReps.Value = New Decimal(New Integer() {6, 0, 0, 0})
         '
@@ -138,7 +136,6 @@ Partial Public Class OptionsForm
         Me.NumMinReps.Name = "NumMinReps"
         Me.NumMinReps.Size = New System.Drawing.Size(60, 21)
         Me.NumMinReps.TabIndex = 20
-        Me.NumMinReps.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         Me.NumMinReps.ThousandsSeparator = True
         Me.NumMinReps.Value = New Decimal(New Integer() {3, 0, 0, 0})
         '
@@ -150,7 +147,6 @@ Partial Public Class OptionsForm
         Me.NumFixedReps.Name = "NumFixedReps"
         Me.NumFixedReps.Size = New System.Drawing.Size(64, 21)
         Me.NumFixedReps.TabIndex = 19
-        Me.NumFixedReps.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         Me.NumFixedReps.ThousandsSeparator = True
         Me.NumFixedReps.Value = New Decimal(New Integer() {3, 0, 0, 0})
         '
@@ -304,7 +300,6 @@ Partial Public Class OptionsForm
         Me.NumIterations.Name = "NumIterations"
         Me.NumIterations.Size = New System.Drawing.Size(64, 21)
         Me.NumIterations.TabIndex = 9
-        Me.NumIterations.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         Me.NumIterations.ThousandsSeparator = True
         Me.NumIterations.Value = New Decimal(New Integer() {100, 0, 0, 0})
         '

@@ -145,7 +145,7 @@ Partial Public Class OptionsForm
 
 
             ' Only the folder has to exist; the log file itself may be new.
-            If Not Directory.Exists(Path.GetDirectoryName(TextSolutionsFile.Text)) Then
+            If TextSolutionsFile.Text = "" OrElse Not Directory.Exists(Path.GetDirectoryName(TextSolutionsFile.Text)) Then
                 ErrProvider.SetError(LblLogFile, myResourceManager.GetString("STR_DIRERROR"))
                 _options.Valid = False
             End If
@@ -195,7 +195,7 @@ Partial Public Class OptionsForm
     ''' <summary>
     ''' Only the inputs that belong to the selected replication mode are editable.
     ''' </summary>
-    Private Sub Replications_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Replications_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioFixedReps.CheckedChanged, RadioVaryReps.CheckedChanged
         NumFixedReps.Enabled = RadioFixedReps.Checked
         NumMinReps.Enabled = RadioVaryReps.Checked
         NumMaxReps.Enabled = RadioVaryReps.Checked
@@ -238,7 +238,6 @@ Partial Public Class OptionsForm
             CType(MdiParent, ExplorerForm).RunOptimization()
         Catch exp As Exception
             OptQuestEx.ShowException(exp)
-            Throw exp
         Finally
             EnableControls(True)
         End Try
@@ -272,7 +271,7 @@ Partial Public Class OptionsForm
         ChkAutomaticStop.Enabled = Not ChkSuggestedSols.Checked
         ChkManualStop.Enabled = Not ChkSuggestedSols.Checked
         ChkNumIterations.Enabled = Not ChkSuggestedSols.Checked
-        NumIterations.Enabled = ChkNumIterations.Enabled
+        NumIterations.Enabled = ChkNumIterations.Enabled AndAlso ChkNumIterations.Checked
 
         If ChkSuggestedSols.Checked Then
             ErrProvider.SetError(ChkManualStop, "")

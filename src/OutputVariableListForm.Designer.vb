@@ -83,6 +83,8 @@ Partial Class OutputVariableListForm
         Me.Controls.Add(Me.Panel2)
         Me.Controls.Add(Me.Panel1)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
+        Me.Location = New System.Drawing.Point(0, 0)
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
         Me.Name = "OutputVariableListForm"
         Me.Text = "Responses"
         Me.Panel2.ResumeLayout(False)

@@ -1,28 +1,29 @@
-' SHELL: to be completed (lead placeholder so the build compiles)
+''' <summary>
+''' MDI child form on the Optimization node while rank and select compares the best solutions.
+''' </summary>
 Public Class RankAndSelectForm
-    Inherits System.Windows.Forms.Form
-
-    Protected m_parent As ExplorerForm
-
-    Public Sub New(ByVal parent As ExplorerForm, ByVal opt As Optimization)
-        MyBase.New()
-        m_parent = parent
-    End Sub
+    Inherits RefineProgressForm
 
     Public Delegate Sub UpdateDisplay()
-    Public Sub RankAndSelectComplete()
+
+    ''' <summary>
+    ''' Lists the opt.RankSelectSolutionCount best solutions and hooks the form on the run.
+    ''' </summary>
+    Public Sub New(ByVal parent As ExplorerForm, ByVal opt As Optimization)
+        MyBase.New(parent, opt, opt.RankSelectSolutionCount)
+        opt.RankAndSelectDisplaySubroutine = AddressOf DisplayReplication
     End Sub
 
-    Protected Overridable ReadOnly Property MyStrings() As String
+    Protected Overrides ReadOnly Property MyStrings() As String
         Get
             Return "QualaVan.OptQuestNETApp.RankAndSelectFormStrings"
         End Get
     End Property
 
-    Public Sub ResizeForm(ByVal size As Size)
-        Me.Size = size
-    End Sub
-
-    Public Sub Print()
+    ''' <summary>
+    ''' Shows the selected best: the best solution once the compared ones have been ranked again.
+    ''' </summary>
+    Public Sub RankAndSelectComplete()
+        DisplayComplete()
     End Sub
 End Class

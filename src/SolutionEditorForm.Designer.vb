@@ -127,6 +127,8 @@ Partial Class SolutionEditorForm
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "SolutionEditorForm"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
+        Me.Location = New System.Drawing.Point(0, 0)
         Me.ShowInTaskbar = False
         Me.ResumeLayout(False)
         Me.PerformLayout()

@@ -70,7 +70,8 @@ Partial Class SuggestedSolutionsForm
         'LabelTitle
         '
         Me.LabelTitle.AutoSize = True
-        Me.LabelTitle.Location = New System.Drawing.Point(10, 4)
+        Me.LabelTitle.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Bold)
+        Me.LabelTitle.Location = New System.Drawing.Point(10, 6)
         Me.LabelTitle.Name = "LabelTitle"
         Me.LabelTitle.TabIndex = 2
         '
@@ -78,11 +79,11 @@ Partial Class SuggestedSolutionsForm
         '
         Me.SolutionListGrid.AllowAddNew = False
         Me.SolutionListGrid.AllowDelete = False
-        Me.SolutionListGrid.Location = New System.Drawing.Point(10, 20)
+        Me.SolutionListGrid.Location = New System.Drawing.Point(10, 30)
         Me.SolutionListGrid.MarqueeStyle = C1.Win.C1TrueDBGrid.MarqueeEnum.HighlightRow
         Me.SolutionListGrid.MultiSelect = C1.Win.C1TrueDBGrid.MultiSelectEnum.None
         Me.SolutionListGrid.Name = "SolutionListGrid"
-        Me.SolutionListGrid.Size = New System.Drawing.Size(580, 272)
+        Me.SolutionListGrid.Size = New System.Drawing.Size(580, 262)
         Me.SolutionListGrid.TabIndex = 0
         '
         'ErrorProvider1
@@ -97,6 +98,8 @@ Partial Class SuggestedSolutionsForm
         Me.Controls.Add(Me.Panel1)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
         Me.Name = "SuggestedSolutionsForm"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
+        Me.Location = New System.Drawing.Point(0, 0)
         Me.Panel1.ResumeLayout(False)
         CType(Me.SolutionListGrid, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)

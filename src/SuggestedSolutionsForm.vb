@@ -19,26 +19,12 @@ Public Class SuggestedSolutionsForm
         MdiParent = parent
     End Sub
 
-    Protected Overridable ReadOnly Property IncludeColumn() As Integer
-        Get
-            Return 0
-        End Get
-    End Property
-    Protected Overridable ReadOnly Property NameColumn() As Integer
-        Get
-            Return 1
-        End Get
-    End Property
-    Protected Overridable ReadOnly Property FeasibleColumn() As Integer
-        Get
-            Return 2
-        End Get
-    End Property
-    Protected Overridable ReadOnly Property TagColumn() As Integer
-        Get
-            Return 3
-        End Get
-    End Property
+    ' Column indices, in the order CreateSolutionDataTable adds the columns; the value columns follow.
+    Protected Const IncludeColumn As Integer = 0
+    Protected Const NameColumn As Integer = 1
+    Protected Const FeasibleColumn As Integer = 2
+    Protected Const TagColumn As Integer = 3
+
     Protected Overridable ReadOnly Property MyStrings() As String
         Get
             Return "QualaVan.OptQuestNETApp.SuggestedSolutionsFormStrings"
@@ -91,7 +77,7 @@ Public Class SuggestedSolutionsForm
     ''' Builds a new table for the current set of included variables; rows already listed are kept,
     ''' with their include boxes saved to the solutions first.
     ''' </summary>
-    Protected Overridable Sub CreateSolutionDataTable()
+    Protected Sub CreateSolutionDataTable()
         Try
             Dim names As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
             Dim sols As New ArrayList
@@ -137,7 +123,7 @@ Public Class SuggestedSolutionsForm
         End Try
     End Sub
 
-    Protected Overridable Sub FillRow(ByVal row As DataRow, ByVal sol As SuggestedSolution)
+    Protected Sub FillRow(ByVal row As DataRow, ByVal sol As SuggestedSolution)
         Dim names As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
 
         Try
@@ -332,9 +318,15 @@ Public Class SuggestedSolutionsForm
 
     Private Sub SuggestedSolutionsForm_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         If m_GridData Is Nothing Then Return
-        ' Controls included or excluded since the table was built change the value columns.
-        If VarKey() <> m_VarKey Then CreateSolutionDataTable()
         SetErrorProvider()
         SolutionListGrid.Rebind(True)
+    End Sub
+
+    ''' <summary>
+    ''' Controls included or excluded since the table was built change the value columns. Checked on
+    ''' paint, as a node form brought back to the front is not activated again under Mono.
+    ''' </summary>
+    Private Sub SuggestedSolutionsForm_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles MyBase.Paint
+        If Not m_GridData Is Nothing AndAlso VarKey() <> m_VarKey Then BeginInvoke(New MethodInvoker(AddressOf CreateSolutionDataTable))
     End Sub
 End Class

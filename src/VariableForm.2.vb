@@ -121,7 +121,7 @@ Partial Public Class VariableForm : Inherits System.Windows.Forms.Form
 
     Private Function GroupBoxHasErrors(ByVal group As GroupBox) As Boolean
         Dim ctrl As Control
-        For Each ctrl In group.Controls
+        For Each ctrl In New ArrayList(group.Controls)
             ' Only controls directly inside the group are checked. The first one with an error
             ' in Controls order receives focus.
             If (ErrProvider.GetError(ctrl).Length > 0) Then

@@ -110,10 +110,13 @@ Namespace C1.Win.C1TrueDBGrid
 
         Private ReadOnly m_caption As New Label With {.Dock = DockStyle.Top, .Height = 17, .Visible = False,
             .TextAlign = ContentAlignment.MiddleCenter, .BackColor = SystemColors.ControlDark, .ForeColor = SystemColors.ControlLightLight}
-        Friend WithEvents View As New GridView
+        Friend WithEvents View As New DataGridView With {.AutoGenerateColumns = False, .ReadOnly = True, .AllowUserToAddRows = False,
+            .AllowUserToDeleteRows = False, .AllowUserToResizeRows = False, .EditMode = DataGridViewEditMode.EditProgrammatically,
+            .BorderStyle = BorderStyle.None, .RowHeadersWidth = 17, .Dock = DockStyle.Fill, .BackgroundColor = SystemColors.Window}
         Private m_table As DataTable
         Friend m_view As DataView
         Private m_lastRow As Integer = -1, m_lastCol As Integer = -1
+        Private m_mouseDown As Boolean ' a user's column resize happens while the button is down (Mono: just after its release)
 
         Public Event BeforeColEdit As EventHandler(Of BeforeColEditEventArgs)
         Public Event AfterColUpdate As EventHandler(Of ColEventArgs)
@@ -131,6 +134,7 @@ Namespace C1.Win.C1TrueDBGrid
         Public ReadOnly Property Frame As GridFrame
         Public ReadOnly Property Images As New List(Of Image)
         Public Property MultiSelect As MultiSelectEnum
+        Public Property MarqueeStyle As MarqueeEnum
         Public Property AllowUpdate As Boolean = True
         Public Property AllowSort As Boolean = True
         Public Property DefColWidth As Integer
@@ -187,7 +191,6 @@ Namespace C1.Win.C1TrueDBGrid
             Frame = New GridFrame(Me)
             Splits.Add(New Split(Me))
             RowHeight = 15
-            View.Dock = DockStyle.Fill
             Controls.Add(View)
             Controls.Add(m_caption)
         End Sub
@@ -364,26 +367,20 @@ Namespace C1.Win.C1TrueDBGrid
             End Set
         End Property
 
-        Public Property MarqueeStyle As MarqueeEnum
-            Get
-                Return View.Marquee
-            End Get
-            Set(value As MarqueeEnum)
-                View.Marquee = value
-            End Set
-        End Property
+        Public ReadOnly Property HScrollBar As New GridScrollBar(Me, True)
+        Public ReadOnly Property VScrollBar As New GridScrollBar(Me, False)
 
-        Public ReadOnly Property HScrollBar As ScrollBar
-            Get
-                Return View.HBar
-            End Get
-        End Property
-
-        Public ReadOnly Property VScrollBar As ScrollBar
-            Get
-                Return View.VBar
-            End Get
-        End Property
+        ''' <summary>Whether the rows and columns overflow the grid's present size (Mono's own scroll
+        ''' bars only catch up when the view paints).</summary>
+        Friend Function NeedsScrollBar(horizontal As Boolean) As Boolean
+            Dim w As Integer = VisibleColumns().Sum(Function(c) c.Width) + If(View.RowHeadersVisible, View.RowHeadersWidth, 0)
+            Dim h As Integer = View.RowCount * View.RowTemplate.Height + Splits(0).CaptionHeight
+            Dim cw As Integer = ClientSize.Width, ch As Integer = ClientSize.Height - Frame.CaptionHeight
+            Dim hs As Boolean = w > cw, vs As Boolean = h > ch
+            hs = hs OrElse (vs AndAlso w > cw - SystemInformation.VerticalScrollBarWidth)
+            vs = vs OrElse (hs AndAlso h > ch - SystemInformation.HorizontalScrollBarHeight)
+            Return If(horizontal, hs, vs)
+        End Function
 
         Protected Overrides Sub OnBackColorChanged(e As EventArgs)
             MyBase.OnBackColorChanged(e)
@@ -425,9 +422,13 @@ Namespace C1.Win.C1TrueDBGrid
         Private Sub View_CellFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs) Handles View.CellFormatting
             If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Return
             Dim s As Style = CellStyle(e.RowIndex, e.ColumnIndex)
-            If SelectedRows.Contains(e.RowIndex) OrElse (View.Marquee = MarqueeEnum.HighlightRow AndAlso e.RowIndex = Row) Then
+            If SelectedRows.Contains(e.RowIndex) OrElse (MarqueeStyle = MarqueeEnum.HighlightRow AndAlso e.RowIndex = Row) Then
                 s.BackColor = SystemColors.Highlight
                 s.ForeColor = SystemColors.HighlightText
+            End If
+            If Not TypeOf View.Columns(e.ColumnIndex) Is DataGridViewCheckBoxColumn Then
+                e.Value = Columns(e.ColumnIndex).CellText(e.RowIndex)
+                e.FormattingApplied = True
             End If
             e.CellStyle.BackColor = s.BackColor
             e.CellStyle.SelectionBackColor = s.BackColor
@@ -458,7 +459,7 @@ Namespace C1.Win.C1TrueDBGrid
         End Sub
 
         Private Sub View_ColumnWidthChanged(sender As Object, e As DataGridViewColumnEventArgs) Handles View.ColumnWidthChanged
-            If Control.MouseButtons = MouseButtons.Left Then RaiseEvent ColResize(Me, New ColResizeEventArgs(e.Column.Index))
+            If m_mouseDown Then RaiseEvent ColResize(Me, New ColResizeEventArgs(e.Column.Index))
         End Sub
 
         Private Sub View_CurrentCellChanged(sender As Object, e As EventArgs) Handles View.CurrentCellChanged
@@ -468,7 +469,12 @@ Namespace C1.Win.C1TrueDBGrid
             View.Invalidate()
         End Sub
 
+        Private Sub View_MouseDown(sender As Object, e As MouseEventArgs) Handles View.MouseDown
+            m_mouseDown = True
+        End Sub
+
         Private Sub View_MouseUp(sender As Object, e As MouseEventArgs) Handles View.MouseUp
+            BeginInvoke(Sub() m_mouseDown = False)
             OnMouseUp(New MouseEventArgs(e.Button, e.Clicks, e.X + View.Left, e.Y + View.Top, e.Delta))
         End Sub
 
@@ -483,35 +489,6 @@ Namespace C1.Win.C1TrueDBGrid
         Private Sub View_KeyPress(sender As Object, e As KeyPressEventArgs) Handles View.KeyPress
             OnKeyPress(e)
         End Sub
-    End Class
-
-    ''' <summary>The DataGridView inside the grid: read-only cells, colors set by the grid.</summary>
-    Friend Class GridView
-        Inherits DataGridView
-        Friend Marquee As MarqueeEnum
-
-        Public Sub New()
-            AutoGenerateColumns = False
-            [ReadOnly] = True
-            AllowUserToAddRows = False
-            AllowUserToDeleteRows = False
-            AllowUserToResizeRows = False
-            EditMode = DataGridViewEditMode.EditProgrammatically
-            BorderStyle = BorderStyle.None
-            RowHeadersWidth = 17
-        End Sub
-
-        Friend ReadOnly Property HBar As ScrollBar
-            Get
-                Return HorizontalScrollBar
-            End Get
-        End Property
-
-        Friend ReadOnly Property VBar As ScrollBar
-            Get
-                Return VerticalScrollBar
-            End Get
-        End Property
     End Class
 
     ''' <summary>Rows the program selects; the grid shows them highlighted.</summary>
@@ -674,6 +651,25 @@ Namespace C1.Win.C1TrueDBGrid
         End Sub
     End Class
 
+    Public Class GridScrollBar
+        Private ReadOnly m_grid As C1TrueDBGrid
+        Private ReadOnly m_horizontal As Boolean
+
+        Friend Sub New(grid As C1TrueDBGrid, horizontal As Boolean)
+            m_grid = grid
+            m_horizontal = horizontal
+        End Sub
+
+        Public ReadOnly Property Visible As Boolean
+            Get
+                Return m_grid.NeedsScrollBar(m_horizontal)
+            End Get
+        End Property
+
+        Public ReadOnly Property Height As Integer = SystemInformation.HorizontalScrollBarHeight
+        Public ReadOnly Property Width As Integer = SystemInformation.VerticalScrollBarWidth
+    End Class
+
     Public Class GridFrame
         Private ReadOnly m_grid As C1TrueDBGrid
 
@@ -786,8 +782,11 @@ Namespace C1.Win.C1TrueDBGrid
         End Sub
 
         Private Sub PrintPage(g As Graphics, b As Rectangle)
-            Dim h As Integer = m_grid.Font.Height + 4, y As Integer = b.Top
             Dim cols As List(Of DataGridViewColumn) = m_grid.VisibleColumns()
+            Dim k As Single = Math.Min(1.0F, CSng(b.Width / Math.Max(1, cols.Sum(Function(c) c.Width))))
+            g.ScaleTransform(k, k)
+            b = New Rectangle(CInt(b.Left / k), CInt(b.Top / k), CInt(b.Width / k), CInt(b.Height / k))
+            Dim h As Integer = m_grid.Font.Height + 4, y As Integer = b.Top
             m_page += 1
             If Not String.IsNullOrEmpty(PageHeader) Then
                 g.DrawString(PageHeader, PageHeaderStyle.Font, Brushes.Black, b.Left, y)

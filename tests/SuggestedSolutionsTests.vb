@@ -1,0 +1,144 @@
+Imports System.Data
+Imports System.Linq
+
+''' <summary>The Suggested Solutions node (SuggestedSolutionsForm) and the solution editor (SolutionEditorForm).</summary>
+Public Class SuggestedSolutionsTests
+
+    Private Shared Function NewProblem(ByVal ParamArray controls() As String) As ArenaExplorerForm
+        Dim main As ArenaExplorerForm = StartMainWindow()
+        CType(GetMember(GetMember(main, "m_StartUpForm"), "NewButton"), Button).PerformClick()
+        Pump()
+        ' Includes through the Controls list, whose boxes are copied to the controls on leaving it.
+        Dim vars As Form = main.ActiveMdiChild
+        Dim grid As Object = GetMember(vars, "VarListGrid")
+        For i As Integer = 0 To CType(GetMember(vars, "m_GridData"), DataTable).Rows.Count - 1
+            If controls.Contains(CType(grid.Columns(GetMember(vars, "TagColumn")).CellValue(i), DecisionVariable).Name) Then
+                grid.Row = i
+                CallMember(grid, "EditCell", GetMember(vars, "IncludeColumn"), True)
+            End If
+        Next
+        Return main
+    End Function
+
+    Private Shared Function Show(ByVal main As ArenaExplorerForm, ByVal node As Integer) As Form
+        CType(GetMember(main, "TreeView1"), TreeView).SelectedNode = CType(GetMember(main, "TreeView1"), TreeView).Nodes(node)
+        Pump()
+        Return main.ActiveMdiChild
+    End Function
+
+    Private Shared Sub Click(ByVal f As Form, ByVal button As String)
+        CType(GetMember(f, button), Button).PerformClick()
+        Pump()
+    End Sub
+
+    Private Shared Function Rows(ByVal list As SuggestedSolutionsForm) As DataRow()
+        Return CType(GetMember(list, "m_GridData"), DataTable).Rows.Cast(Of DataRow).ToArray()
+    End Function
+
+    ''' <summary>The editor's value boxes by control name.</summary>
+    Private Shared Function Boxes(ByVal editor As SolutionEditorForm) As Dictionary(Of String, TextBox)
+        Return CType(GetMember(editor, "ValuesPanel"), Panel).Controls.OfType(Of TextBox).ToDictionary(Function(b) CType(b.Tag, DecisionVariable).Name)
+    End Function
+
+    Private Shared Function Strings(ByVal table As String, ByVal key As String) As String
+        Return New Resources.ResourceManager("QualaVan.OptQuestNETApp." & table, GetType(ExplorerForm).Assembly).GetString(key)
+    End Function
+
+    <Fact>
+    Public Sub ASolutionIsAddedWithValuesListedWithItsFeasibilityExcludedDeletedAndUndone()
+        OnUiThread("Bank.xml", Sub()
+                                   Dim main As ArenaExplorerForm = NewProblem("Teller", "MaxQueue")
+                                   Dim p As ProblemDefinition = main.OptProblem
+                                   Dim list As SuggestedSolutionsForm = Show(main, 4)
+                                   Dim con As Constraint = p.AddConstraint()
+                                   con.Expression = "[Teller] <= 2" : con.Included = True
+                                   p.ValidateConstraint(con)
+                                   Assert.IsType(Of ArenaSuggestedSolutionsForm)(list)
+                                   Dim cols As DataColumnCollection = CType(GetMember(list, "m_GridData"), DataTable).Columns
+                                   Assert.True(cols.Contains("Teller") AndAlso cols.Contains("MaxQueue") AndAlso Not cols.Contains("Staff[1..3]"))
+
+                                   Click(list, "AddBtn")
+                                   Dim editor As SolutionEditorForm = main.ActiveMdiChild
+                                   Assert.IsType(Of ArenaSolutionEditorForm)(editor)
+                                   Dim sol As SuggestedSolution = p.SuggestedSolutions(0)
+                                   CType(GetMember(editor, "NameText"), TextBox).Text = "Trial"
+                                   Boxes(editor)("Teller").Text = "7"
+                                   Click(editor, "BtnOK")
+                                   Assert.Equal(Strings("ArenaSolutionEditorFormStrings", "STR_BADVALUE"), Messages.Last())
+                                   Assert.True(sol.NewSolution)
+                                   Assert.Same(editor, main.ActiveMdiChild)
+
+                                   Boxes(editor)("Teller").Text = "3"
+                                   Boxes(editor)("MaxQueue").Text = "10.5"
+                                   Click(editor, "BtnOK")
+                                   Assert.False(sol.NewSolution)
+                                   Assert.True(sol.Valid)
+                                   Assert.Same(list, main.ActiveMdiChild)
+                                   Dim row As DataRow = Rows(list).Single()
+                                   Assert.Equal("Trial", row(1))
+                                   Assert.Equal(Strings("ArenaSuggestedSolutionsFormStrings", "STR_INFEASIBLE"), row(2))
+                                   Assert.Equal({3.0, 10.5}, {row("Teller"), row("MaxQueue")})
+                                   Assert.Equal(1, p.NumUserSolutions)
+
+                                   Dim grid As Object = GetMember(list, "SolutionListGrid")
+                                   Dim view As DataGridView = GetMember(grid, "View")
+                                   view.CurrentCell = view(1, 0)
+                                   CallMember(grid, "EditCell", 0, False)
+                                   Show(main, 5)
+                                   Assert.Equal(0, p.NumUserSolutions)
+
+                                   list = Show(main, 4)
+                                   Click(list, "DeleteBtn")
+                                   Assert.Empty(Rows(list))
+                                   Assert.Equal(0, p.SuggestedSolutions.Count)
+                                   CType(GetMember(main, "UndoItem1"), MenuItem).PerformClick()
+                                   Pump()
+                                   Assert.Same(sol, Rows(list).Single()(3))
+                                   Assert.Same(sol, p.SuggestedSolutions(0))
+
+                                   Dim file As String = Path.Combine(TempFolder(), "bank.opt")
+                                   main.CurrentFile = file
+                                   CType(GetMember(main, "MenuSave"), MenuItem).PerformClick()
+                                   CallMember(main, "LoadRecentFile", file)
+                                   Pump()
+                                   row = Rows(Show(main, 4)).Single()
+                                   Assert.Equal({False, "Trial", 3.0, 10.5}, {row(0), row(1), row("Teller"), row("MaxQueue")})
+                               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ANewSolutionLeftByCancelOrNoIsDropped_AndUndoPutsBackAnEditedOnesValues()
+        OnUiThread("Bank.xml", Sub()
+                                   Dim main As ArenaExplorerForm = NewProblem("Teller")
+                                   Dim p As ProblemDefinition = main.OptProblem
+                                   Dim list As SuggestedSolutionsForm = Show(main, 4)
+                                   Click(list, "AddBtn")
+                                   Click(main.ActiveMdiChild, "BtnCancel")
+                                   Assert.Equal(0, p.SuggestedSolutions.Count)
+
+                                   Click(list, "AddBtn")
+                                   Answer = DialogResult.No
+                                   Show(main, 5)
+                                   Assert.Equal(Strings("ArenaSolutionEditorFormStrings", "STR_CONFIRMSAVE"), Messages.Last())
+                                   Assert.Equal(0, p.SuggestedSolutions.Count)
+
+                                   list = Show(main, 4)
+                                   Click(list, "AddBtn")
+                                   Click(main.ActiveMdiChild, "BtnOK")
+                                   Dim sol As SuggestedSolution = p.SuggestedSolutions(0)
+                                   Dim teller As Long = p.FindVariableByName("Teller").VarID
+                                   Assert.Equal(2.0, sol.GetValue(teller))
+                                   main.EditSuggestedSolution(sol)
+                                   Pump()
+                                   Dim editor As SolutionEditorForm = main.ActiveMdiChild
+                                   Boxes(editor)("Teller").Text = "1"
+                                   Click(editor, "BtnOK")
+                                   Assert.Equal(1.0, sol.GetValue(teller))
+                                   Assert.Equal(1.0, Rows(list).Single()("Teller"))
+                                   CType(GetMember(main, "UndoItem1"), MenuItem).PerformClick()
+                                   Pump()
+                                   Assert.Equal(2.0, sol.GetValue(teller))
+                                   Assert.Equal(2.0, Rows(list).Single()("Teller"))
+                               End Sub)
+    End Sub
+End Class
