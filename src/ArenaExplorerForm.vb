@@ -258,6 +258,8 @@ Public Class ArenaExplorerForm
 			v.SimulationOutput.Dim1 = index1
 			v.SimulationOutput.Dim2 = index2
 			v.SimulationOutput.ArrayType = SimulationOutput.ArenaOutElementType.ARRAYELEMENT
+			' The element's own symbol, numbered from the array's first as a control element's is.
+			v.SimulationOutput.SymbolNumber = v.SimulationOutput.StartIndex + v.SimulationOutput.Dim1UpperLimit * Math.Max(index2 - 1, 0) + index1 - 1
 			v.Name = v.SimulationOutput.DisplayName
 			v.Included = True
 

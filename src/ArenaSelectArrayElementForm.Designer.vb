@@ -57,7 +57,6 @@ Partial Class ArenaSelectArrayElementForm
         Me.NumDim1.Name = "NumDim1"
         Me.NumDim1.Size = New System.Drawing.Size(72, 20)
         Me.NumDim1.TabIndex = 1
-        Me.NumDim1.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         '
         'NumDim2
         '
@@ -65,7 +64,6 @@ Partial Class ArenaSelectArrayElementForm
         Me.NumDim2.Name = "NumDim2"
         Me.NumDim2.Size = New System.Drawing.Size(72, 20)
         Me.NumDim2.TabIndex = 2
-        Me.NumDim2.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         '
         'LblDim1
         '

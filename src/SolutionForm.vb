@@ -8,8 +8,8 @@ Public Class SolutionForm
 
     Protected m_parent As ExplorerForm
     Protected m_GridData As DataTable
-    Private m_Problem As ProblemDefinition
     Private m_opt As Optimization
+    Public OptProblem As ProblemDefinition
 
     Public Delegate Sub UpdateDisplay()
     Public Delegate Sub UpdateStatus()
@@ -30,23 +30,11 @@ Public Class SolutionForm
         End Get
     End Property
 
-    Public Property OptProblem() As ProblemDefinition
-        Get
-            Return m_Problem
-        End Get
-        Set(ByVal Value As ProblemDefinition)
-            m_Problem = Value
-        End Set
-    End Property
-
     ''' <summary>
     ''' Setting the run hooks this form's displays to it and builds the grid's columns from the
     ''' problem's included decision variables, so OptProblem must be set first.
     ''' </summary>
-    Public Property Opt() As Optimization
-        Get
-            Return m_opt
-        End Get
+    Public WriteOnly Property Opt() As Optimization
         Set(ByVal Value As Optimization)
             m_opt = Value
             m_opt.DisplaySubroutine = AddressOf DisplaySolution
@@ -70,7 +58,7 @@ Public Class SolutionForm
             m_GridData = New DataTable("ImprovedSolutions")
             m_GridData.Columns.Add(names.GetString("STR_ITERATION"), GetType(Integer))
             m_GridData.Columns.Add(names.GetString("STR_OBJECTIVE"), GetType(Double))
-            For Each var As DecisionVariable In m_Problem.DecisionVars
+            For Each var As DecisionVariable In OptProblem.DecisionVars
                 If var.Included Then m_GridData.Columns.Add(var.Name, GetType(Double))
             Next
             BestGrid.DataSource = m_GridData
@@ -125,7 +113,7 @@ Public Class SolutionForm
             row.Item(0) = cur.GetIteration()
             row.Item(1) = cur.GetObjectiveValue()
             Dim col As Integer = 2
-            For Each var As DecisionVariable In m_Problem.DecisionVars
+            For Each var As DecisionVariable In OptProblem.DecisionVars
                 If var.Included Then
                     row.Item(col) = cur.GetVariableValue(var.OptQuestVar)
                     col += 1

@@ -1,13 +1,14 @@
+Imports System.Data
 Imports System.Linq
 
+''' <summary>
+''' Refine (additional replications, rank and select) and the efficient frontier, run through the
+''' main window on the bank model: Teller (1..6) and MaxQueue (0..20), cost minimized.
+''' </summary>
 Public Class RefineTests
 
-    Private Shared Sub Shot(ByVal name As String)
-        Pump(500)
-        Diagnostics.Process.Start("import", "-window root /tmp/refine/" & name & ".png").WaitForExit()
-    End Sub
-
-    Private Shared Function Setup(ByVal iterations As Integer, ByVal reps As Options.ErrorControlType, ParamArray constraints() As String) As ArenaExplorerForm
+    ''' <summary>Opens a saved problem in the main window and runs it (Run > Start).</summary>
+    Private Shared Function RunBank(ByVal iterations As Integer, ByVal constraint As String, Optional ByVal iterationStop As Boolean = True) As ArenaExplorerForm
         Dim p As New ProblemDefinition
         Dim sim As New SimulationIF(p)
         sim.Connect() : sim.Init() : sim.LoadModelData()
@@ -18,19 +19,17 @@ Public Class RefineTests
         For Each o As OutputVariable In p.OutputVars
             o.Included = (o.Name = "Total Cost" OrElse o.Name = "Customers Served")
         Next
-        For Each e As String In constraints
-            Dim c As Constraint = p.AddConstraint()
-            c.Name = "C" & p.Constraints.Count : c.Expression = e : c.Included = True
-            p.ValidateConstraint(c)
-        Next
+        Dim c As Constraint = p.AddConstraint()
+        c.Name = "Served" : c.Expression = constraint : c.Included = True
+        p.ValidateConstraint(c)
         Dim ob As Objective = p.AddObjective()
         ob.Name = "Cost" : ob.Expression = "[Total Cost]" : ob.Maximize = False : ob.Active = True
         p.ValidateObjective(ob)
         p.Options.SolutionLogFilePath = Path.Combine(TempFolder(), "run.log")
         p.Options.AutoStop = False
-        p.Options.IterationCountStop = True
+        p.Options.IterationCountStop = iterationStop
         p.Options.NumIterations = iterations
-        p.Options.ErrorControl = reps
+        p.Options.ErrorControl = Options.ErrorControlType.FIXEDREPLICATIONS
         p.Options.NumFixedReplications = 2
         Dim file As String = Path.Combine(TempFolder(), "bank.opt")
         OptFile.WriteOptFile(file, p)
@@ -43,92 +42,123 @@ Public Class RefineTests
     End Function
 
     Private Shared Function NodeForm(ByVal main As ExplorerForm, ByVal index As String) As Form
-        Return CType(GetMember(main, "m_Explorer"), Object).Item(CInt(GetMember(main, index))).NodeForm
+        Dim i As Integer = CInt(GetMember(main, index))
+        Return If(i < 0, Nothing, CType(GetMember(main, "m_Explorer"), Object).Item(i).NodeForm)
+    End Function
+
+    ''' <summary>Clicks Refine on the best solutions page and picks an option on the Refine page.</summary>
+    Private Shared Function Refine(ByVal main As ExplorerForm, ByVal radio As String) As AdvancedOptimizationForm
+        CType(GetMember(NodeForm(main, "m_PostOptNodeIndex"), "BtnRefine"), Button).PerformClick()
+        Pump()
+        Dim adv As AdvancedOptimizationForm = NodeForm(main, "m_AdvOptNodeIndex")
+        CType(GetMember(adv, radio), RadioButton).PerformClick()
+        Return adv
+    End Function
+
+    Private Shared Function Rows(ByVal form As Form) As DataRow()
+        Return CType(GetMember(form, "m_GridData"), DataTable).Rows.Cast(Of DataRow).ToArray()
+    End Function
+
+    Private Shared Function Box(ByVal adv As AdvancedOptimizationForm, ByVal name As String) As NumericUpDown
+        Return GetMember(adv, name)
     End Function
 
     <Fact>
-    Public Sub Explore()
+    Public Sub MoreReplicationsOfTheThreeBestFillTheProgressFormAndTheBestSolutionsShowTheNewMeans()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = Setup(20, Options.ErrorControlType.FIXEDREPLICATIONS, "[Customers Served] >= 300")
-                                   CType(GetMember(NodeForm(main, "m_PostOptNodeIndex"), "BtnRefine"), Button).PerformClick()
-                                   Pump()
-                                   Dim adv As AdvancedOptimizationForm = NodeForm(main, "m_AdvOptNodeIndex")
-                                   CType(GetMember(adv, "RadioReplications"), RadioButton).PerformClick()
-                                   Shot("c_radioreps")
-                                   Dim nm As NumericUpDown = GetMember(adv, "NumMaxReps")
-                                   Console.WriteLine("NUM: [" & nm.Text & "] " & nm.Value.ToString() & " " & nm.Controls.Count & " " & String.Join(";", nm.Controls.Cast(Of Control).Select(Function(c) c.GetType().Name & c.Bounds.ToString() & "[" & c.Text & "]")))
-                                   nm.TextAlign = HorizontalAlignment.Left
-                                   Shot("c2_left")
-                                   CType(GetMember(adv, "NumRepSolutions"), NumericUpDown).Value = 3
+                                   Dim main As ArenaExplorerForm = RunBank(10, "[Customers Served] >= 300")
+                                   Dim adv As AdvancedOptimizationForm = Refine(main, "RadioReplications")
+                                   Box(adv, "NumMaxReps").Value = 4
+                                   Box(adv, "NumRepSolutions").Value = 3
+                                   Dim before As DataRow() = Rows(NodeForm(main, "m_PostOptNodeIndex"))
                                    CType(GetMember(adv, "BtnRunAdv"), Button).PerformClick()
-                                   Shot("d_repsdone")
-                                   Dim tm As New Windows.Forms.Timer With {.Interval = 1500}
-                                   AddHandler tm.Tick, Sub()
-                                                           tm.Stop()
-                                                           Diagnostics.Process.Start("import", "-window root /tmp/refine/d2_print.png").WaitForExit()
-                                                           For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                                               If f.Modal Then Console.WriteLine("MODAL " & f.Text) : f.Close()
-                                                           Next
-                                                       End Sub
-                                   tm.Start()
-                                   Console.WriteLine("ACTIVE " & main.ActiveMdiChild.GetType().Name)
-                                   CType(GetMember(main, "MenuPrint"), MenuItem).PerformClick()
-                                   Console.WriteLine("MSG1: " & String.Join(" | ", Messages))
-                                   CType(GetMember(main, "TreeView1"), TreeView).SelectedNode = CType(GetMember(main, "m_Explorer"), Object).Item(CInt(GetMember(main, "m_PostOptNodeIndex"))).Node
-                                   Shot("e_best")
-                                   CType(GetMember(main, "TreeView1"), TreeView).SelectedNode = CType(GetMember(main, "m_Explorer"), Object).Item(CInt(GetMember(main, "m_AdvOptNodeIndex"))).Node
-                                   CType(GetMember(adv, "RadioRankSelect"), RadioButton).PerformClick()
-                                   Shot("f_radiors")
-                                   CType(GetMember(adv, "BtnRunAdv"), Button).PerformClick()
-                                   Shot("g_rsdone")
-                                   CType(GetMember(main, "TreeView1"), TreeView).SelectedNode = CType(GetMember(main, "m_Explorer"), Object).Item(CInt(GetMember(main, "m_PostOptNodeIndex"))).Node
-                                   Shot("h_best")
-                                   Console.WriteLine("MSG2: " & String.Join(" | ", Messages))
-                               End Sub)
-    End Sub
 
-    <Fact>
-    Public Sub ExploreShort()
-        OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = Setup(3, Options.ErrorControlType.NONE, "[Customers Served] >= 300")
-                                   CType(GetMember(NodeForm(main, "m_PostOptNodeIndex"), "BtnRefine"), Button).PerformClick()
-                                   Pump()
-                                   Shot("s_refine")
-                                   Console.WriteLine("MSGS: " & String.Join(" | ", Messages))
-                                   Dim adv As AdvancedOptimizationForm = NodeForm(main, "m_AdvOptNodeIndex")
-                                   CType(GetMember(adv, "RadioRankSelect"), RadioButton).PerformClick()
-                                   Shot("s_radiors")
-                                   Dim box As NumericUpDown = GetMember(adv, "NumRSSolCount")
-                                   Dim tb As Control = box.Controls.Cast(Of Control).First(Function(c) TypeOf c Is TextBox)
-                                   For Each ch As Char In {"a"c, "7"c, ChrW(8)}
-                                       Dim ka As New KeyPressEventArgs(ch)
-                                       CallMember(tb, "OnKeyPress", ka)
-                                       Console.WriteLine("KEY " & AscW(ch) & " handled=" & ka.Handled)
+                                   Dim progress As Form = NodeForm(main, "m_SolutionsNodeIndex")
+                                   Assert.IsType(Of AddReplicationsForm)(progress)
+                                   Assert.True(progress.Visible)
+                                   Assert.StartsWith("Additional replications complete", CType(GetMember(progress, "LblStatus"), Label).Text)
+                                   Dim reps As DataRow() = Rows(progress)
+                                   Assert.Equal(before.Take(3).Select(Function(r) r(1)), reps.Select(Function(r) r(1)))
+                                   Assert.All(reps, Sub(r) Assert.Equal(6, r(2)))
+                                   Dim best As DataRow() = Rows(NodeForm(main, "m_PostOptNodeIndex"))
+                                   For Each r As DataRow In reps
+                                       Assert.Equal(r(3), best.First(Function(b) b(1).Equals(r(1)))(2))
+                                       Assert.NotEqual(r(3), before.First(Function(b) b(1).Equals(r(1)))(2))
                                    Next
-                                   box.Value = 7
-                                   tb.Focus()
-                                   Pump(300)
-                                   Dim pr = Diagnostics.Process.Start("xdotool", "key End BackSpace a 6")
-                                   Pump(1500)
-                                   Console.WriteLine("TYPED: [" & tb.Text & "] focused=" & tb.Focused)
-                                   Shot("s_typed")
-                                   CType(GetMember(adv, "BtnRunAdv"), Button).PerformClick()
-                                   Shot("s_rsdone")
-                                   CType(GetMember(main, "TreeView1"), TreeView).SelectedNode = CType(GetMember(main, "m_Explorer"), Object).Item(CInt(GetMember(main, "m_AdvOptNodeIndex"))).Node
-                                   CType(GetMember(adv, "RadioReplications"), RadioButton).PerformClick()
-                                   CType(GetMember(adv, "BtnRunAdv"), Button).PerformClick()
-                                   Shot("s_repsdone")
-                                   Console.WriteLine("MSGS2: " & String.Join(" | ", Messages))
+                                   Assert.False(CType(GetMember(NodeForm(main, "m_PostOptNodeIndex"), "BtnMore"), Button).Enabled)
                                End Sub)
     End Sub
 
     <Fact>
-    Public Sub ExploreEF()
+    Public Sub RankAndSelectAmongTheFiveBestPutsTheSelectedBestOnTop_IgnoringALetterInACountBox()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = Setup(10, Options.ErrorControlType.NONE, "(250, 300, 350) <= [Customers Served]")
+                                   Dim main As ArenaExplorerForm = RunBank(10, "[Customers Served] >= 300")
+                                   Dim adv As AdvancedOptimizationForm = Refine(main, "RadioRankSelect")
+                                   Dim count As NumericUpDown = Box(adv, "NumRSSolCount")
+                                   Dim typing As Control = count.Controls.Cast(Of Control).First(Function(c) TypeOf c Is TextBox)
+                                   For Each key As Char In {"x"c, "5"c, ChrW(8)}
+                                       Dim e As New KeyPressEventArgs(key)
+                                       CallMember(typing, "OnKeyPress", e)
+                                       Assert.Equal(key = "x"c, e.Handled)
+                                   Next
+                                   count.Value = 5
+                                   Box(adv, "NumRSReps").Value = 12
+                                   CType(GetMember(adv, "IZone"), Control).Text = "0.5"
+                                   CType(GetMember(adv, "ComboProb"), ComboBox).SelectedIndex = 4
+                                   CType(GetMember(adv, "BtnRunAdv"), Button).PerformClick()
+
+                                   Dim rs As Form = NodeForm(main, "m_SolutionsNodeIndex")
+                                   Assert.IsType(Of RankAndSelectForm)(rs)
+                                   Dim compared As DataRow() = Rows(rs)
+                                   Assert.Equal(5, compared.Length)
+                                   Assert.All(compared, Sub(r) Assert.InRange(CInt(r(2)), 3, 12))
+                                   Dim top As DataRow = Rows(NodeForm(main, "m_PostOptNodeIndex"))(0)
+                                   Dim selected As DataRow = compared.OrderBy(Function(r) CDbl(r(3))).First()
+                                   Assert.Equal(selected(1), top(1))
+                                   Assert.Equal(selected(3), top(2))
+                                   Assert.Contains("iteration " & CStr(top(1)), CType(GetMember(rs, "LblStatus"), Label).Text)
+                               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RefineDefaultsAfterARunOfOneSolutionStayWithinTheCountBoxes()
+        OnUiThread("Bank.xml", Sub()
+                                   Dim main As ArenaExplorerForm = RunBank(1, "[Customers Served] >= 300")
+                                   Dim adv As AdvancedOptimizationForm = Refine(main, "RadioRankSelect")
+                                   Assert.Equal(1D, Box(adv, "NumRepSolutions").Value)
+                                   Assert.Equal(5D, Box(adv, "NumRSSolCount").Value)
+                                   Assert.Equal(12D, Box(adv, "NumRSReps").Value)
+                                   Dim best As Double = CDbl(Rows(NodeForm(main, "m_PostOptNodeIndex"))(0)(2))
+                                   Assert.Equal((best * 0.01).ToString("F2"), CType(GetMember(adv, "IZone"), Control).Text)
+                               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ThreeBoundsOfAConstraintGiveAFrontierOfThreePoints()
+        OnUiThread("Bank.xml", Sub()
+                                   Dim main As ArenaExplorerForm = RunBank(10, "(350, 300, 250) <= [Customers Served]")
+                                   Dim ef As Form = NodeForm(main, "m_EFNodeIndex")
+                                   Assert.IsType(Of EfficientFrontierForm)(ef)
+                                   Dim points As DataRow() = Rows(ef)
+                                   Assert.Equal({"350", "300", "250"}, points.Select(Function(r) r(1)))
+                                   Assert.All(points, Sub(r) Assert.Equal("Yes", r(3)))
+                                   ' Each looser bound keeps every solution found before, so its best costs no more.
+                                   Dim costs As Double() = points.Select(Function(r) CDbl(r(2))).ToArray()
+                                   Assert.Equal(costs.OrderByDescending(Function(x) x), costs)
                                    CType(GetMember(main, "TreeView1"), TreeView).SelectedNode = CType(GetMember(main, "m_Explorer"), Object).Item(CInt(GetMember(main, "m_EFNodeIndex"))).Node
-                                   Shot("x_ef")
-                                   Console.WriteLine("MSGEF: " & String.Join(" | ", Messages))
+                                   Pump()
+                                   Assert.True(ef.Visible)
+                                   Assert.Equal(main.ChildSize, ef.Size)
+                               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub VaryingBoundsWithoutAnIterationLimitAreRefused()
+        OnUiThread("Bank.xml", Sub()
+                                   Dim main As ArenaExplorerForm = RunBank(10, "(350, 300, 250) <= [Customers Served]", False)
+                                   Dim text As String = New Resources.ResourceManager("QualaVan.OptQuestNETApp.ArenaExplorerFormStrings", GetType(ExplorerForm).Assembly).GetString("STR_ERRVARBOUNDS")
+                                   Assert.Contains(text, Messages)
+                                   Assert.Null(NodeForm(main, "m_EFNodeIndex"))
                                End Sub)
     End Sub
 End Class

@@ -83,6 +83,7 @@ Public Class ResponsesTests
                                    Dim element As OutputVariable = Outputs(all).Single(Function(o) o.Name = "QueueLength[2]")
                                    Assert.True(element.Included)
                                    Assert.Equal(2, element.SimulationOutput.Dim1)
+                                   Assert.Equal(element.SimulationOutput.StartIndex + 1, element.SimulationOutput.SymbolNumber)
                                    Assert.Contains(element, CType(GetMember(GetMember(main, "m_ProblemDefn"), "OutputVars"), OutputVariableCollection).Cast(Of OutputVariable))
                                End Sub)
     End Sub
