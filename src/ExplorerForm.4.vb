@@ -69,6 +69,7 @@ Partial Public Class ExplorerForm
                                 expNode.NodeForm.Enabled = Not OptInProgress
                             End If
                             expNode.NodeForm.BringToFront()
+                            expNode.NodeForm.Activate()
 
                             Exit Sub
 

@@ -316,17 +316,13 @@ Public Class SuggestedSolutionsForm
         DeleteBtn.Enabled = setValue
     End Sub
 
+    ''' <summary>
+    ''' Controls included or excluded since the table was built change the value columns.
+    ''' </summary>
     Private Sub SuggestedSolutionsForm_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         If m_GridData Is Nothing Then Return
+        If VarKey() <> m_VarKey Then CreateSolutionDataTable()
         SetErrorProvider()
         SolutionListGrid.Rebind(True)
-    End Sub
-
-    ''' <summary>
-    ''' Controls included or excluded since the table was built change the value columns. Checked on
-    ''' paint, as a node form brought back to the front is not activated again under Mono.
-    ''' </summary>
-    Private Sub SuggestedSolutionsForm_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles MyBase.Paint
-        If Not m_GridData Is Nothing AndAlso VarKey() <> m_VarKey Then BeginInvoke(New MethodInvoker(AddressOf CreateSolutionDataTable))
     End Sub
 End Class

@@ -141,4 +141,17 @@ Public Class SuggestedSolutionsTests
                                    Assert.Equal(2.0, Rows(list).Single()("Teller"))
                                End Sub)
     End Sub
+    <Fact>
+    Public Sub TheOptionsWindowShownAgainCountsTheIncludedSolutions()
+        OnUiThread("Bank.xml", Sub()
+                                   Dim main As ArenaExplorerForm = NewProblem("Teller")
+                                   Dim chk As CheckBox = CType(GetMember(Show(main, 5), "ChkSuggestedSols"), CheckBox)
+                                   Assert.False(chk.Enabled)
+                                   Show(main, 4)
+                                   main.OptProblem.AddSuggestedSolution().Included = True
+                                   Show(main, 5)
+                                   Assert.True(chk.Enabled)
+                                   Assert.Contains("(1)", chk.Text)
+                               End Sub)
+    End Sub
 End Class
