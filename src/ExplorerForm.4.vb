@@ -648,6 +648,13 @@ Partial Public Class ExplorerForm
             '-------------------------------------------
             SaveOptFileChanges()
 
+            'Close the start form
+            '-------------------
+            If Not (m_StartUpForm Is Nothing) Then
+                m_StartUpForm.Close()
+                m_StartUpForm = Nothing
+            End If
+
             'Change our state
             '----------------
             EnableMenusAndToolbar(ExplorerState.EXP_LOADPROBLEM)

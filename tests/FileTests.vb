@@ -75,8 +75,8 @@ Public Class FileTests
                                 Dim file As String = Path.Combine(TempFolder(), "notes.opt")
                                 IO.File.WriteAllText(file, "just some notes" & vbLf)
                                 Assert.False(OptFile.IsXMLFormat(file))
-                                Assert.ThrowsAny(Of Exception)(Sub() Call New VB6File().ReadVB6File(file, New ProblemDefinition))
                                 Assert.ThrowsAny(Of Exception)(Sub() OptFile.ReadOptFile(file, New ProblemDefinition))
+                                Assert.ThrowsAny(Of Exception)(Sub() Call New VB6File().ReadVB6File(file, New ProblemDefinition))
                             End Sub)
     End Sub
 

@@ -51,7 +51,7 @@ Public Class MainWindowTests
                                    Assert.Equal({"WaitTime"}, Texts(tree.Nodes(1).Nodes(0).Nodes))
                                    Assert.EndsWith("[" & Strings("STR_NEWFILENAME") & "]", main.Text)
                                    Assert.All(main.Menu.MenuItems.Cast(Of MenuItem), Sub(m) Assert.True(m.Enabled))
-                                   Assert.DoesNotContain(Application.OpenForms.Cast(Of Form), Function(f) TypeOf f Is LoadingFileForm)
+                                   Assert.DoesNotContain(Application.OpenForms.Cast(Of Form), Function(f) TypeOf f Is LoadingFileForm OrElse TypeOf f Is StartUpForm)
                                End Sub)
     End Sub
 

@@ -264,7 +264,11 @@ Namespace C1.Win.C1TrueDBGrid
             Set(value As Integer)
                 If value < 0 OrElse value >= View.RowCount Then Return
                 Dim c As Integer = Col
-                If c < 0 OrElse Not View.Columns(c).Visible Then c = View.Columns.GetFirstColumn(DataGridViewElementStates.Visible).Index
+                If c < 0 OrElse Not View.Columns(c).Visible Then
+                    Dim first As DataGridViewColumn = View.Columns.Cast(Of DataGridViewColumn)().FirstOrDefault(Function(x) x.Visible)
+                    If first Is Nothing Then Return
+                    c = first.Index
+                End If
                 View.CurrentCell = View(c, value)
             End Set
         End Property
