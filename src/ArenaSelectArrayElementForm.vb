@@ -88,6 +88,13 @@ Public Class ArenaSelectArrayElementForm
                     End If
                 End If
             End If
+            ' The boxes take any index, and OK checks it against the array's limits kept in Tag: a
+            ' box held to them would turn a typed index outside them into the nearest limit unseen.
+            For Each box As NumericUpDown In New NumericUpDown() {NumDim1, NumDim2}
+                box.Tag = New Decimal() {box.Minimum, box.Maximum}
+                box.Minimum = 0
+                box.Maximum = Integer.MaxValue
+            Next
         Catch ex As System.Exception
             OptQuestEx.ShowException(ex)
         End Try
@@ -128,14 +135,14 @@ Public Class ArenaSelectArrayElementForm
             ' as typed. Empty text makes Parse throw, which the catch reports while the dialog
             ' stays open.
             Dim num As Integer = Integer.Parse(Me.NumDim1.Text)
-            If num > NumDim1.Maximum OrElse num < NumDim1.Minimum Then
+            If num > NumDim1.Tag(1) OrElse num < NumDim1.Tag(0) Then
                 MessageBox.Show(resourceManager.GetString("STR_ROWERR"), resourceManager.GetString("STR_ERROR"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return
             End If
 
             If Me.NumDim2.Visible Then
                 num = Integer.Parse(Me.NumDim2.Text)
-                If num > NumDim2.Maximum OrElse num < NumDim2.Minimum Then
+                If num > NumDim2.Tag(1) OrElse num < NumDim2.Tag(0) Then
                     MessageBox.Show(resourceManager.GetString("STR_COLERR"), resourceManager.GetString("STR_ERROR"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Return
                 End If

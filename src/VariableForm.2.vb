@@ -100,13 +100,12 @@ Partial Public Class VariableForm : Inherits System.Windows.Forms.Form
     ''' rearranges the name display for list mode.
     ''' </summary>
     Protected Overridable Sub SetSimulationSpecificFields()
-        If m_varList Is Nothing = False Then
-            NameLbl.Visible = False
-            ' The list text box takes over the hidden label's space and position so long name
-            ' lists have more room.
-            NameListText.Width += NameLbl.Width
-            NameListText.Location = New System.Drawing.Point(NameLbl.Location.X, NameLbl.Location.Y)
-        End If
+        ' The list text box takes over the hidden label's space so long name lists have more room,
+        ' and lines up with the description box again when one variable is edited.
+        NameLbl.Visible = m_varList Is Nothing
+        Dim left As Integer = If(m_varList Is Nothing, DescrText.Left, NameLbl.Left)
+        NameListText.Width += NameListText.Left - left
+        NameListText.Left = left
     End Sub
 
     Public Function FormHasErrors() As Boolean

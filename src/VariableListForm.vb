@@ -539,6 +539,9 @@ Public Class VariableListForm
             ' Size the grid for the current number of variables
             ResizeGrid()
 
+            ' Mark a list first shown with invalid variables in it
+            SetErrorProvider()
+
             ' Select the first variable
             If m_GridData.Rows.Count > 0 Then
                 ' Selecting a row in code raises no SelChange, so GridSelectChange is called
