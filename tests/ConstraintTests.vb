@@ -3,25 +3,11 @@ Imports System.Linq
 ''' <summary>The constraint and objective editors (ConstraintForm, ObjectiveEditor), their lists and undo.</summary>
 Public Class ConstraintTests
 
-    ''' <summary>A new problem on the sample model with its controls MaxQueue and Teller included.</summary>
-    Private Shared Function NewProblem() As ArenaExplorerForm
-        Dim main As ArenaExplorerForm = StartMainWindow()
-        CType(GetMember(GetMember(main, "m_StartUpForm"), "NewButton"), Button).PerformClick()
-        Pump()
-        CType(GetMember(main.ActiveMdiChild, "SelectAllBtn"), Button).PerformClick()
-        Return main
-    End Function
-
     Private Shared Function Editor(Of T As ConstraintForm)(ByVal main As ExplorerForm, ByVal menu As String) As T
         CType(GetMember(main, menu), MenuItem).PerformClick()
         Pump()
         Return CType(main.ActiveMdiChild, T)
     End Function
-
-    Private Shared Sub Click(ByVal f As Form, ByVal button As String)
-        GetMember(f, button).PerformClick()
-        Pump()
-    End Sub
 
     Private Shared Sub ClickTreeNode(ByVal f As ConstraintForm, ByVal text As String)
         Dim tv As TreeView = GetMember(f, "TreeView1")
@@ -41,7 +27,7 @@ Public Class ConstraintTests
     <Fact>
     Public Sub AConstraintBuiltWithTheTreeAndButtonsIsCheckedAndStoredAndABadOneIsRefused()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = NewProblem()
+                                   Dim main As ArenaExplorerForm = NewProblem(True)
                                    Dim f As ArenaConstraintForm = Editor(Of ArenaConstraintForm)(main, "MenuAddConstraint")
                                    ExprBox(f).SelectedText = "2"
                                    Click(f, "BtnMult")
@@ -72,7 +58,7 @@ Public Class ConstraintTests
     <Fact>
     Public Sub ObjectivesAreAddedWithTheirGoalOneIsSelectedActiveAndOneDeleted()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = NewProblem()
+                                   Dim main As ArenaExplorerForm = NewProblem(True)
                                    For Each name As String In {"A", "B"}
                                        Dim f As ArenaObjectiveEditor = Editor(Of ArenaObjectiveEditor)(main, "MenuAddObjective")
                                        Assert.True(CType(GetMember(f, "MinimizeBtn"), RadioButton).Visible)
@@ -98,7 +84,7 @@ Public Class ConstraintTests
     <Fact>
     Public Sub UndoRestoresTheValuesBeforeAnEditAndADeletedConstraint()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = NewProblem()
+                                   Dim main As ArenaExplorerForm = NewProblem(True)
                                    Dim f As ArenaConstraintForm = Editor(Of ArenaConstraintForm)(main, "MenuAddConstraint")
                                    f.Expression = "[Teller] >= 1"
                                    Click(f, "BtnOK")
@@ -120,7 +106,7 @@ Public Class ConstraintTests
     <Fact>
     Public Sub LeavingAChangedEditorAsksAndNoDropsANewConstraintWhileCancelKeepsAnOldOne()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = NewProblem()
+                                   Dim main As ArenaExplorerForm = NewProblem(True)
                                    Dim f As ArenaConstraintForm = Editor(Of ArenaConstraintForm)(main, "MenuAddConstraint")
                                    f.Expression = "[Teller] >= 1"
                                    Click(f, "BtnOK")
@@ -141,7 +127,7 @@ Public Class ConstraintTests
     <Fact>
     Public Sub TheListMarksAnInvalidIncludedConstraintThoughTheCurrentRowIsExcluded()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = NewProblem()
+                                   Dim main As ArenaExplorerForm = NewProblem(True)
                                    For Each expr As String In {"[Nope] >= 1", "[Teller] >= 1"}
                                        Dim f As ArenaConstraintForm = Editor(Of ArenaConstraintForm)(main, "MenuAddConstraint")
                                        f.ConstraintName = If(expr.Contains("Nope"), "A", "B")

@@ -5,14 +5,6 @@ Imports System.Linq
 ''' <summary>The Controls node and its category nodes (VariableListForm), the control editor (VariableForm) and the array-element dialog.</summary>
 Public Class ControlsTests
 
-    ''' <summary>A new problem on the sample model; its Controls list is the active window.</summary>
-    Private Shared Function NewProblem() As ArenaExplorerForm
-        Dim main As ArenaExplorerForm = StartMainWindow()
-        CType(GetMember(GetMember(main, "m_StartUpForm"), "NewButton"), Button).PerformClick()
-        Pump()
-        Return main
-    End Function
-
     Private Shared Function Show(ByVal main As ArenaExplorerForm, ByVal node As TreeNode) As Form
         CType(GetMember(main, "TreeView1"), TreeView).SelectedNode = node
         Pump()
@@ -43,20 +35,11 @@ Public Class ControlsTests
         CallMember(list, "GridSelectChange")
     End Sub
 
-    Private Shared Sub Click(ByVal f As Form, ByVal button As String)
-        GetMember(f, button).PerformClick()
-        Pump()
-    End Sub
-
     Private Shared Sub Type(ByVal editor As VariableForm, ByVal box As String, ByVal text As String)
         Dim b As Control = GetMember(editor, box)
         b.Text = text
         CallMember(b, "OnLeave", EventArgs.Empty)
     End Sub
-
-    Private Shared Function Strings(ByVal table As String, ByVal key As String) As String
-        Return New Resources.ResourceManager("QualaVan.OptQuestNETApp." & table, GetType(ExplorerForm).Assembly).GetString(key)
-    End Function
 
     <Fact>
     Public Sub TheControlsAndCategoryNodesListTheirControls_SelectAllClearAllAndIncludeOne()

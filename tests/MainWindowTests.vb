@@ -8,14 +8,6 @@ Public Class MainWindowTests
         Return New Resources.ResourceManager("QualaVan.OptQuestNETApp.ArenaExplorerFormStrings", GetType(ExplorerForm).Assembly).GetString(key)
     End Function
 
-    ''' <summary>Starts the main window and clicks New on the start-up page.</summary>
-    Private Shared Function NewProblem() As ArenaExplorerForm
-        Dim main As ArenaExplorerForm = StartMainWindow()
-        CType(GetMember(GetMember(main, "m_StartUpForm"), "NewButton"), Button).PerformClick()
-        Pump()
-        Return main
-    End Function
-
     Private Shared Function Texts(ByVal nodes As TreeNodeCollection) As String()
         Return nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray()
     End Function

@@ -4,13 +4,6 @@ Imports System.Linq
 ''' <summary>The Responses node and its category and data-type nodes (OutputVariableListForm) and the array-element dialog.</summary>
 Public Class ResponsesTests
 
-    Private Shared Function NewProblem() As ArenaExplorerForm
-        Dim main As ArenaExplorerForm = StartMainWindow()
-        CType(GetMember(GetMember(main, "m_StartUpForm"), "NewButton"), Button).PerformClick()
-        Pump()
-        Return main
-    End Function
-
     Private Shared Function Show(ByVal main As ArenaExplorerForm, ByVal node As TreeNode) As Form
         CType(GetMember(main, "TreeView1"), TreeView).SelectedNode = node
         Pump()

@@ -50,17 +50,8 @@ Public Class RunTests
         Return main.ActiveMdiChild
     End Function
 
-    Private Shared Sub Click(ByVal target As Object, ByVal name As String)
-        GetMember(target, name).PerformClick()
-        Pump()
-    End Sub
-
     Private Shared Function Rows(ByVal f As Form) As DataRow()
         Return CType(GetMember(f, "m_GridData"), DataTable).Rows.Cast(Of DataRow).ToArray()
-    End Function
-
-    Private Shared Function Strings(ByVal table As String, ByVal key As String) As String
-        Return New Resources.ResourceManager("QualaVan.OptQuestNETApp." & table, GetType(ExplorerForm).Assembly).GetString(key)
     End Function
 
     <Fact>

@@ -26,11 +26,6 @@ Public Class SuggestedSolutionsTests
         Return main.ActiveMdiChild
     End Function
 
-    Private Shared Sub Click(ByVal f As Form, ByVal button As String)
-        CType(GetMember(f, button), Button).PerformClick()
-        Pump()
-    End Sub
-
     Private Shared Function Rows(ByVal list As SuggestedSolutionsForm) As DataRow()
         Return CType(GetMember(list, "m_GridData"), DataTable).Rows.Cast(Of DataRow).ToArray()
     End Function
@@ -38,10 +33,6 @@ Public Class SuggestedSolutionsTests
     ''' <summary>The editor's value boxes by control name.</summary>
     Private Shared Function Boxes(ByVal editor As SolutionEditorForm) As Dictionary(Of String, TextBox)
         Return CType(GetMember(editor, "ValuesPanel"), Panel).Controls.OfType(Of TextBox).ToDictionary(Function(b) CType(b.Tag, DecisionVariable).Name)
-    End Function
-
-    Private Shared Function Strings(ByVal table As String, ByVal key As String) As String
-        Return New Resources.ResourceManager("QualaVan.OptQuestNETApp." & table, GetType(ExplorerForm).Assembly).GetString(key)
     End Function
 
     <Fact>

@@ -96,6 +96,25 @@ Public Module TestSupport
         Return main
     End Function
 
+    ''' <summary>Starts the main window and clicks New on the start-up page (then Select All in the Controls list).</summary>
+    Public Function NewProblem(Optional ByVal includeAll As Boolean = False) As ArenaExplorerForm
+        Dim main As ArenaExplorerForm = StartMainWindow()
+        Click(GetMember(main, "m_StartUpForm"), "NewButton")
+        If includeAll Then Click(main.ActiveMdiChild, "SelectAllBtn")
+        Return main
+    End Function
+
+    ''' <summary>Clicks a button of a window (by its field name) and lets the window react.</summary>
+    Public Sub Click(ByVal target As Object, ByVal button As String)
+        GetMember(target, button).PerformClick()
+        Pump()
+    End Sub
+
+    ''' <summary>A text of one of the program's string tables.</summary>
+    Public Function Strings(ByVal table As String, ByVal key As String) As String
+        Return New Resources.ResourceManager("QualaVan.OptQuestNETApp." & table, GetType(ExplorerForm).Assembly).GetString(key)
+    End Function
+
     ''' <summary>Calls a member of the program that is not public (a handler or a protected routine).</summary>
     Public Function CallMember(ByVal target As Object, ByVal name As String, ByVal ParamArray args() As Object) As Object
         Dim t As Type = target.GetType()

@@ -5,15 +5,6 @@ Imports System.Linq
 ''' <summary>Undo with the toolbar's drop-down of ten entries, and Print (print preview) of the list windows.</summary>
 Public Class UndoPrintTests
 
-    ''' <summary>A new problem on the sample model with its controls MaxQueue and Teller included.</summary>
-    Private Shared Function NewProblem() As ArenaExplorerForm
-        Dim main As ArenaExplorerForm = StartMainWindow()
-        GetMember(GetMember(main, "m_StartUpForm"), "NewButton").PerformClick()
-        Pump()
-        GetMember(main.ActiveMdiChild, "SelectAllBtn").PerformClick()
-        Return main
-    End Function
-
     Private Shared Function Click(ByVal target As Object, ByVal name As String) As Form
         GetMember(target, name).PerformClick()
         Pump()
@@ -42,7 +33,7 @@ Public Class UndoPrintTests
     <Fact>
     Public Sub UndoDropDown_ListsEachEditAndDelete_AndItemKUndoesEntryKDroppingTheNewerOnes()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = NewProblem()
+                                   Dim main As ArenaExplorerForm = NewProblem(True)
                                    Dim teller As DecisionVariable = main.OptProblem.FindVariableByName("Teller")
                                    main.EditVariable(teller)
                                    Pump()
@@ -71,7 +62,7 @@ Public Class UndoPrintTests
     <Fact>
     Public Sub Undo_KeepsTheTenNewestEntries_AndWithNoneLeftTheUndoButtonChangesNothing()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = NewProblem()
+                                   Dim main As ArenaExplorerForm = NewProblem(True)
                                    Dim con As Constraint = EditConstraint(main, Enumerable.Range(0, 12).ToArray())
                                    Assert.Equal(Enumerable.Repeat("Modify C", 10), UndoMenu(main))
                                    Click(main, "UndoItem10")
@@ -106,7 +97,7 @@ Public Class UndoPrintTests
     <Fact>
     Public Sub Print_PreviewsEachListWindowsRowsUnderThePageHeader()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = NewProblem()
+                                   Dim main As ArenaExplorerForm = NewProblem(True)
                                    EditConstraint(main, 1)
                                    Dim f As Form = Click(main, "MenuAddObjective")
                                    Click(f, "SumAllBtn")
@@ -128,7 +119,7 @@ Public Class UndoPrintTests
     <Fact>
     Public Sub Print_OfAWindowWithoutAGrid_SaysThereIsNothingToPrint()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = NewProblem()
+                                   Dim main As ArenaExplorerForm = NewProblem(True)
                                    Assert.Null(Print(main, 5))
                                    Assert.Equal({New Resources.ResourceManager("QualaVan.OptQuestNETApp.ArenaExplorerFormStrings", GetType(ExplorerForm).Assembly).GetString("STR_NOPRINT")}, Messages)
                                End Sub)
