@@ -105,7 +105,7 @@ Public Class ArenaSelectArrayElementForm
 
     Public Property Dimension1() As Integer
         Get
-            Return CType(NumDim1.Value, Integer)
+            Return CType(OptionsForm.TypedValue(NumDim1), Integer)
         End Get
         Set(ByVal Value As Integer)
             Me.NumDim1.Value = Value
@@ -120,7 +120,7 @@ Public Class ArenaSelectArrayElementForm
             Else
                 If Me._var.SimulationVar.NumDimensions = 1 Then Return -1
             End If
-            Return CType(Me.NumDim2.Value, Integer)
+            Return CType(OptionsForm.TypedValue(Me.NumDim2), Integer)
         End Get
         Set(ByVal Value As Integer)
             Me.NumDim2.Value = Value

@@ -796,14 +796,15 @@ Public Class Optimization
     End Sub
 
     ''' <summary>
-    ''' RunSuggestedSolutions limits the run to one iteration per user solution and ignores every
+    ''' RunSuggestedSolutions limits the run to one iteration per included user solution, plus the
+    ''' first one that SuggestSolution builds from the variables' suggested values, and ignores every
     ''' other stop option.
     ''' </summary>
     Protected Sub SetStopOptions()
         Try
 
             If (_problem.Options.RunSuggestedSolutions) Then
-                SetMaximumIterations(_problem.NumUserSolutions)
+                SetMaximumIterations(_problem.NumUserSolutions + 1)
                 Return
             End If
 

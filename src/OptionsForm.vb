@@ -117,9 +117,23 @@ Partial Public Class OptionsForm
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The number that a box shows, kept within its limits. Under Mono a NumericUpDown can miss
+    ''' the first key typed after its value was set, so that its Value keeps the old number while
+    ''' the box shows the new one; the text is read here as .NET's Value reads it.
+    ''' </summary>
+    Friend Shared Function TypedValue(ByVal box As NumericUpDown) As Decimal
+        Dim typed As Decimal
+        If Decimal.TryParse(box.Text, typed) Then box.Value = Math.Min(Math.Max(typed, box.Minimum), box.Maximum)
+        Return box.Value
+    End Function
+
     Protected Sub CheckOptions()
         Try
             Dim myResourceManager As New ResourceManager(MyStrings, Me.GetType.Assembly)
+            For Each box As NumericUpDown In New NumericUpDown() {NumIterations, NumFixedReps, NumMinReps, NumMaxReps, NumCIPct}
+                TypedValue(box)
+            Next
             ' Clear earlier markers first so that fixed fields lose their error icons. The
             ' stop-option error is always shown on ChkManualStop.
             ErrProvider.SetError(ChkManualStop, "") ' reset the error message

@@ -153,7 +153,7 @@ Public Class PostOptimizationForm
     ''' The main window closes this form and lists the best solutions anew after the run.
     ''' </summary>
     Private Sub BtnMore_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnMore.Click
-        m_parent.RunMoreIterations(CInt(NumMore.Value))
+        m_parent.RunMoreIterations(CInt(OptionsForm.TypedValue(NumMore)))
     End Sub
 
     Public Sub Print()
