@@ -3,12 +3,6 @@ Imports System.Linq
 ''' <summary>The constraint and objective editors (ConstraintForm, ObjectiveEditor), their lists and undo.</summary>
 Public Class ConstraintTests
 
-    Private Shared Function Editor(Of T As ConstraintForm)(ByVal main As ExplorerForm, ByVal menu As String) As T
-        CType(GetMember(main, menu), MenuItem).PerformClick()
-        Pump()
-        Return CType(main.ActiveMdiChild, T)
-    End Function
-
     Private Shared Sub ClickTreeNode(ByVal f As ConstraintForm, ByVal text As String)
         Dim tv As TreeView = GetMember(f, "TreeView1")
         Dim b As Drawing.Rectangle = tv.Nodes.Cast(Of TreeNode).SelectMany(Function(r) r.Nodes.Cast(Of TreeNode)).Single(Function(n) n.Text = text).Bounds
@@ -28,7 +22,7 @@ Public Class ConstraintTests
     Public Sub AConstraintBuiltWithTheTreeAndButtonsIsCheckedAndStoredAndABadOneIsRefused()
         OnUiThread("Bank.xml", Sub()
                                    Dim main As ArenaExplorerForm = NewProblem(True)
-                                   Dim f As ArenaConstraintForm = Editor(Of ArenaConstraintForm)(main, "MenuAddConstraint")
+                                   Dim f As ArenaConstraintForm = Click(main, "MenuAddConstraint")
                                    ExprBox(f).SelectedText = "2"
                                    Click(f, "BtnMult")
                                    ClickTreeNode(f, "MaxQueue")
@@ -60,7 +54,7 @@ Public Class ConstraintTests
         OnUiThread("Bank.xml", Sub()
                                    Dim main As ArenaExplorerForm = NewProblem(True)
                                    For Each name As String In {"A", "B"}
-                                       Dim f As ArenaObjectiveEditor = Editor(Of ArenaObjectiveEditor)(main, "MenuAddObjective")
+                                       Dim f As ArenaObjectiveEditor = Click(main, "MenuAddObjective")
                                        Assert.True(CType(GetMember(f, "MinimizeBtn"), RadioButton).Visible)
                                        Assert.False(CType(GetMember(f, "BtnLE"), Button).Visible)
                                        f.ConstraintName = name
@@ -85,7 +79,7 @@ Public Class ConstraintTests
     Public Sub UndoRestoresTheValuesBeforeAnEditAndADeletedConstraint()
         OnUiThread("Bank.xml", Sub()
                                    Dim main As ArenaExplorerForm = NewProblem(True)
-                                   Dim f As ArenaConstraintForm = Editor(Of ArenaConstraintForm)(main, "MenuAddConstraint")
+                                   Dim f As ArenaConstraintForm = Click(main, "MenuAddConstraint")
                                    f.Expression = "[Teller] >= 1"
                                    Click(f, "BtnOK")
                                    Dim con As Constraint = main.OptProblem.Constraints(0)
@@ -107,11 +101,11 @@ Public Class ConstraintTests
     Public Sub LeavingAChangedEditorAsksAndNoDropsANewConstraintWhileCancelKeepsAnOldOne()
         OnUiThread("Bank.xml", Sub()
                                    Dim main As ArenaExplorerForm = NewProblem(True)
-                                   Dim f As ArenaConstraintForm = Editor(Of ArenaConstraintForm)(main, "MenuAddConstraint")
+                                   Dim f As ArenaConstraintForm = Click(main, "MenuAddConstraint")
                                    f.Expression = "[Teller] >= 1"
                                    Click(f, "BtnOK")
                                    Dim con As Constraint = main.OptProblem.Constraints(0)
-                                   Editor(Of ArenaConstraintForm)(main, "MenuAddConstraint")
+                                   Click(main, "MenuAddConstraint")
                                    Answer = DialogResult.No
                                    main.EditConstraint(con)
                                    Pump()
@@ -129,7 +123,7 @@ Public Class ConstraintTests
         OnUiThread("Bank.xml", Sub()
                                    Dim main As ArenaExplorerForm = NewProblem(True)
                                    For Each expr As String In {"[Nope] >= 1", "[Teller] >= 1"}
-                                       Dim f As ArenaConstraintForm = Editor(Of ArenaConstraintForm)(main, "MenuAddConstraint")
+                                       Dim f As ArenaConstraintForm = Click(main, "MenuAddConstraint")
                                        f.ConstraintName = If(expr.Contains("Nope"), "A", "B")
                                        f.Expression = expr
                                        Click(f, "BtnOK")

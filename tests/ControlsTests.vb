@@ -5,23 +5,17 @@ Imports System.Linq
 ''' <summary>The Controls node and its category nodes (VariableListForm), the control editor (VariableForm) and the array-element dialog.</summary>
 Public Class ControlsTests
 
-    Private Shared Function Show(ByVal main As ArenaExplorerForm, ByVal node As TreeNode) As Form
-        CType(GetMember(main, "TreeView1"), TreeView).SelectedNode = node
-        Pump()
-        Return main.ActiveMdiChild
-    End Function
-
     Private Shared Function ControlsNode(ByVal main As ArenaExplorerForm) As TreeNode
         Return CType(GetMember(main, "TreeView1"), TreeView).Nodes(0)
     End Function
 
     ''' <summary>The list's rows in the grid's order.</summary>
-    Private Shared Function Rows(ByVal list As VariableListForm) As DataRow()
+    Private Shared Function Listed(ByVal list As VariableListForm) As DataRow()
         Return CType(GetMember(GetMember(list, "VarListGrid"), "m_view"), DataView).Cast(Of DataRowView).Select(Function(r) r.Row).ToArray()
     End Function
 
     Private Shared Function RowOf(ByVal list As VariableListForm, ByVal name As String) As Integer
-        Return Array.FindIndex(Rows(list), Function(r) r(GetMember(list, "NameColumn")) = name)
+        Return Array.FindIndex(Listed(list), Function(r) r(GetMember(list, "NameColumn")) = name)
     End Function
 
     ''' <summary>Selects the named rows as clicks (with Ctrl) in the grid do.</summary>
@@ -47,7 +41,7 @@ Public Class ControlsTests
                                    Dim main As ArenaExplorerForm = NewProblem()
                                    Dim all As VariableListForm = main.ActiveMdiChild
                                    Dim grid As Object = GetMember(all, "VarListGrid")
-                                   Dim r As DataRow() = Rows(all)
+                                   Dim r As DataRow() = Listed(all)
                                    Assert.Equal(New Object() {False, "User Specified", "MaxQueue", "Variable", "Continuous", 9.0, 10.0, 11.0, "N/A"}, r(0).ItemArray.Take(9))
                                    Assert.Equal(New Object() {"Staff[1..3]", "Array"}, {r(1)(2), r(1)(4)})
                                    Assert.Equal(New Object() {False, "Resources", "Teller", "Resource", "Discrete", 1.0, 2.0, 3.0, "1"}, r(2).ItemArray.Take(9))
@@ -55,19 +49,19 @@ Public Class ControlsTests
                                    Assert.NotEqual(Color.LightGray, CallMember(grid, "CellStyle", 2, 0).BackColor)
 
                                    Dim resources As VariableListForm = Show(main, ControlsNode(main).Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Resources"))
-                                   Assert.Equal({"Teller"}, Rows(resources).Select(Function(x) CStr(x(2))))
+                                   Assert.Equal({"Teller"}, Listed(resources).Select(Function(x) CStr(x(2))))
                                    Assert.False(GetMember(resources, "VarListGrid").Splits(0).DisplayColumns(1).Visible)
 
                                    Show(main, ControlsNode(main))
                                    Click(all, "SelectAllBtn")
-                                   Assert.Equal({True, False, True}, Rows(all).Select(Function(x) CBool(x(0))))
+                                   Assert.Equal({True, False, True}, Listed(all).Select(Function(x) CBool(x(0))))
                                    Click(all, "ClearAllBtn")
-                                   Assert.Equal({False, False, False}, Rows(all).Select(Function(x) CBool(x(0))))
+                                   Assert.Equal({False, False, False}, Listed(all).Select(Function(x) CBool(x(0))))
                                    For Each i As Integer In {1, 2}
                                        grid.Row = i
                                        CallMember(grid, "EditCell", 0, True)
                                    Next
-                                   Assert.Equal({False, False, True}, Rows(all).Select(Function(x) CBool(x(0))))
+                                   Assert.Equal({False, False, True}, Listed(all).Select(Function(x) CBool(x(0))))
                                    Show(main, CType(GetMember(main, "TreeView1"), TreeView).Nodes(2))
                                    Assert.Equal({"Teller"}, main.OptProblem.DecisionVars.Cast(Of DecisionVariable).Where(Function(v) v.Included).Select(Function(v) v.Name))
                                End Sub)
@@ -93,7 +87,7 @@ Public Class ControlsTests
                                    Dim v As DecisionVariable = main.OptProblem.FindVariableByName("MaxQueue")
                                    Assert.Equal(New Object() {DecisionVariable.VariableType.VARDISCRETE, 8.0, 9.0, 12.0, 0.5, True, True},
                                                 {v.Type, v.LowerBound, v.SuggestedValue, v.UpperBound, v.DiscreteStepSize, v.Included, v.Valid})
-                                   Dim row As DataRow = Rows(main.ActiveMdiChild).Single()
+                                   Dim row As DataRow = Listed(main.ActiveMdiChild).Single()
                                    Assert.Equal(New Object() {True, "Discrete", 8.0, 9.0, 12.0}, {row(0), row(4), row(5), row(6), row(7)})
                                End Sub)
     End Sub
@@ -134,7 +128,7 @@ Public Class ControlsTests
                                    Dim vars = {"MaxQueue", "Teller"}.Select(Function(n) main.OptProblem.FindVariableByName(n))
                                    Dim design As DecisionVariable.VariableType = DecisionVariable.VariableType.VARDESIGN
                                    Assert.Equal(New Object() {design, 9.0, 20.0, design, 1.0, 20.0}, vars.SelectMany(Function(v) New Object() {v.Type, v.LowerBound, v.UpperBound}))
-                                   Assert.Equal(New Object() {20.0, 20.0}, {Rows(list)(0)(7), Rows(list)(2)(7)})
+                                   Assert.Equal(New Object() {20.0, 20.0}, {Listed(list)(0)(7), Listed(list)(2)(7)})
 
                                    Dim label As Label = GetMember(editor, "NameLbl")
                                    For Each names As String() In {New String() {"MaxQueue", "Teller"}, New String() {"Teller"}}
@@ -174,7 +168,7 @@ Public Class ControlsTests
                                    Dim element As DecisionVariable = main.OptProblem.FindVariableByName("Staff[2]")
                                    Assert.True(element.Included)
                                    Assert.Equal(2, element.SimulationVar.Dim1)
-                                   Assert.True(Rows(list)(RowOf(list, "Staff[2]"))(0))
+                                   Assert.True(Listed(list)(RowOf(list, "Staff[2]"))(0))
                                    Assert.Contains("Shifts", ControlsNode(main).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
                                End Sub)
     End Sub

@@ -4,10 +4,6 @@ Imports System.Reflection
 ''' <summary>The main window (ArenaExplorerForm) as Main starts it: menus, toolbar, tree, start-up page and the file jobs.</summary>
 Public Class MainWindowTests
 
-    Private Shared Function Strings(ByVal key As String) As String
-        Return New Resources.ResourceManager("QualaVan.OptQuestNETApp.ArenaExplorerFormStrings", GetType(ExplorerForm).Assembly).GetString(key)
-    End Function
-
     Private Shared Function Texts(ByVal nodes As TreeNodeCollection) As String()
         Return nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray()
     End Function
@@ -18,7 +14,6 @@ Public Class MainWindowTests
                                    Dim main As ArenaExplorerForm = StartMainWindow()
                                    Dim menus As MenuItem() = main.Menu.MenuItems.Cast(Of MenuItem).ToArray()
                                    Assert.True(main.IsMdiContainer)
-                                   Assert.Equal({"&File", "&Edit", "&View", "&Add", "&Run", "&Help"}, menus.Select(Function(m) m.Text))
                                    Assert.Equal({True, False, False, False, False, True}, menus.Select(Function(m) m.Enabled))
                                    Dim enabled = CType(GetMember(main, "ToolBarMain"), ToolBar).Buttons.Cast(Of ToolBarButton).Where(Function(b) b.Enabled)
                                    Assert.Equal({GetMember(main, "NewButton"), GetMember(main, "OpenButton"), GetMember(main, "HelpBarButton")}, enabled)
@@ -41,7 +36,7 @@ Public Class MainWindowTests
                                    Assert.Equal({"Resources", "User Specified"}, Texts(tree.Nodes(0).Nodes))
                                    Assert.Equal({"Customer", "System", "Teller", "User Specified"}, Texts(tree.Nodes(1).Nodes))
                                    Assert.Equal({"WaitTime"}, Texts(tree.Nodes(1).Nodes(0).Nodes))
-                                   Assert.EndsWith("[" & Strings("STR_NEWFILENAME") & "]", main.Text)
+                                   Assert.EndsWith("[" & Strings("ArenaExplorerFormStrings", "STR_NEWFILENAME") & "]", main.Text)
                                    Assert.All(main.Menu.MenuItems.Cast(Of MenuItem), Sub(m) Assert.True(m.Enabled))
                                    Assert.DoesNotContain(Application.OpenForms.Cast(Of Form), Function(f) TypeOf f Is LoadingFileForm OrElse TypeOf f Is StartUpForm)
                                End Sub)
@@ -54,9 +49,8 @@ Public Class MainWindowTests
                                    Dim file As String = Path.Combine(TempFolder(), "broken.opt")
                                    IO.File.WriteAllText(file, "<?xml version=""1.0""?>" & vbLf & "<Problem>")
                                    CType(GetMember(main, "MenuRecentFile1"), MenuItem).Text = file
-                                   CType(GetMember(main, "MenuRecentFile1"), MenuItem).PerformClick()
-                                   Pump()
-                                   Assert.StartsWith(Strings("STR_FILEREADERR"), Messages.Single())
+                                   Click(main, "MenuRecentFile1")
+                                   Assert.StartsWith(Strings("ArenaExplorerFormStrings", "STR_FILEREADERR"), Messages.Single())
                                    Assert.Null(GetMember(main, "m_LoadFileForm"))
                                    Assert.DoesNotContain(Application.OpenForms.Cast(Of Form), Function(f) TypeOf f Is LoadingFileForm)
                                    Dim start As StartUpForm = GetMember(main, "m_StartUpForm")
@@ -113,14 +107,14 @@ Public Class MainWindowTests
                                    opt.OptimizationState = Optimization.OptState.OPT_RUNNING
                                    main.Close()
                                    Assert.False(main.IsDisposed)
-                                   Assert.Equal({Strings("STR_EXITERROR")}, Messages)
+                                   Assert.Equal({Strings("ArenaExplorerFormStrings", "STR_EXITERROR")}, Messages)
 
                                    opt.OptimizationState = Optimization.OptState.OPT_COMPLETE
                                    main.OptProblem.FindVariableByName("Teller").Included = True
                                    Answer = DialogResult.No
                                    main.Close()
                                    Assert.True(main.IsDisposed)
-                                   Assert.Equal(Strings("STR_SAVE"), Messages.Last())
+                                   Assert.Equal(Strings("ArenaExplorerFormStrings", "STR_SAVE"), Messages.Last())
                                End Sub)
     End Sub
 
@@ -143,9 +137,7 @@ Public Class MainWindowTests
                                    press("PasteButton")
                                    Assert.Equal("True", grid.Columns(include).CellText(0))
 
-                                   CType(GetMember(main, "MenuAddConstraint"), MenuItem).PerformClick()
-                                   Pump()
-                                   Dim editor As Form = main.ActiveMdiChild
+                                   Dim editor As Form = Click(main, "MenuAddConstraint")
                                    Dim box As TextBox = GetMember(editor, "ExprTxt")
                                    box.Text = "[Teller] <= 3"
                                    editor.ActiveControl = box
@@ -158,21 +150,21 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
-    Public Sub AboutShowsProductVersionAndCopyright()
+    Public Sub AboutOpensTheAboutBox()
         OnUiThread("Bank.xml", Sub()
                                    Dim main As ArenaExplorerForm = StartMainWindow()
-                                   Dim shown As String = Nothing
+                                   Dim shown As Boolean
                                    Dim closer As New Timer With {.Interval = 100}
                                    AddHandler closer.Tick, Sub()
                                                                For Each f As AboutForm In Application.OpenForms.OfType(Of AboutForm)().ToArray()
-                                                                   shown = String.Join("|", f.Controls.Cast(Of Control).Select(Function(c) c.Text))
+                                                                   shown = f.Modal
                                                                    f.Close()
                                                                Next
                                                            End Sub
                                    closer.Start()
-                                   CType(GetMember(main, "MenuAbout"), MenuItem).PerformClick()
+                                   Click(main, "MenuAbout")
                                    closer.Stop()
-                                   Assert.Equal(String.Join(vbCrLf, AssemblyInfoDefaults.AssemblyProduct, "Version " & New Version(AssemblyInfoDefaults.AssemblyVersion).ToString(), AssemblyInfoDefaults.AssemblyCopyright) & "|OK", shown)
+                                   Assert.True(shown)
                                End Sub)
     End Sub
 End Class

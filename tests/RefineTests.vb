@@ -7,56 +7,22 @@ Imports System.Linq
 ''' </summary>
 Public Class RefineTests
 
-    ''' <summary>Opens a saved problem in the main window and runs it (Run > Start).</summary>
+    ''' <summary>Opens the bank problem (two replications a solution) in the main window and runs it (Run > Start).</summary>
     Private Shared Function RunBank(ByVal iterations As Integer, ByVal constraint As String, Optional ByVal iterationStop As Boolean = True) As ArenaExplorerForm
-        Dim p As New ProblemDefinition
-        Dim sim As New SimulationIF(p)
-        sim.Connect() : sim.Init() : sim.LoadModelData()
-        For Each d As DecisionVariable In p.DecisionVars
-            If d.Name = "Teller" Then d.Included = True : d.LowerBound = 1 : d.UpperBound = 6 : d.DiscreteStepSize = 1 : d.SuggestedValue = 6
-            If d.Name = "MaxQueue" Then d.Included = True : d.LowerBound = 0 : d.UpperBound = 20 : d.SuggestedValue = 10
-        Next
-        For Each o As OutputVariable In p.OutputVars
-            o.Included = (o.Name = "Total Cost" OrElse o.Name = "Customers Served")
-        Next
-        Dim c As Constraint = p.AddConstraint()
-        c.Name = "Served" : c.Expression = constraint : c.Included = True
-        p.ValidateConstraint(c)
-        Dim ob As Objective = p.AddObjective()
-        ob.Name = "Cost" : ob.Expression = "[Total Cost]" : ob.Maximize = False : ob.Active = True
-        p.ValidateObjective(ob)
-        p.Options.SolutionLogFilePath = Path.Combine(TempFolder(), "run.log")
-        p.Options.AutoStop = False
+        Dim p As ProblemDefinition = BankProblem(iterations, constraint)
         p.Options.IterationCountStop = iterationStop
-        p.Options.NumIterations = iterations
-        p.Options.ErrorControl = Options.ErrorControlType.FIXEDREPLICATIONS
         p.Options.NumFixedReplications = 2
-        Dim file As String = Path.Combine(TempFolder(), "bank.opt")
-        OptFile.WriteOptFile(file, p)
-        Dim main As ArenaExplorerForm = StartMainWindow()
-        CallMember(main, "LoadOptFile", file)
-        Pump()
-        CType(GetMember(main, "MenuStartOpt"), MenuItem).PerformClick()
-        Pump()
+        Dim main As ArenaExplorerForm = OpenProblem(p)
+        Click(main, "MenuStartOpt")
         Return main
-    End Function
-
-    Private Shared Function NodeForm(ByVal main As ExplorerForm, ByVal index As String) As Form
-        Dim i As Integer = CInt(GetMember(main, index))
-        Return If(i < 0, Nothing, CType(GetMember(main, "m_Explorer"), Object).Item(i).NodeForm)
     End Function
 
     ''' <summary>Clicks Refine on the best solutions page and picks an option on the Refine page.</summary>
     Private Shared Function Refine(ByVal main As ExplorerForm, ByVal radio As String) As AdvancedOptimizationForm
-        CType(GetMember(NodeForm(main, "m_PostOptNodeIndex"), "BtnRefine"), Button).PerformClick()
-        Pump()
+        Click(NodeForm(main, "m_PostOptNodeIndex"), "BtnRefine")
         Dim adv As AdvancedOptimizationForm = NodeForm(main, "m_AdvOptNodeIndex")
         CType(GetMember(adv, radio), RadioButton).PerformClick()
         Return adv
-    End Function
-
-    Private Shared Function Rows(ByVal form As Form) As DataRow()
-        Return CType(GetMember(form, "m_GridData"), DataTable).Rows.Cast(Of DataRow).ToArray()
     End Function
 
     Private Shared Function Box(ByVal adv As AdvancedOptimizationForm, ByVal name As String) As NumericUpDown
@@ -145,8 +111,7 @@ Public Class RefineTests
                                    ' Each looser bound keeps every solution found before, so its best costs no more.
                                    Dim costs As Double() = points.Select(Function(r) CDbl(r(2))).ToArray()
                                    Assert.Equal(costs.OrderByDescending(Function(x) x), costs)
-                                   CType(GetMember(main, "TreeView1"), TreeView).SelectedNode = CType(GetMember(main, "m_Explorer"), Object).Item(CInt(GetMember(main, "m_EFNodeIndex"))).Node
-                                   Pump()
+                                   Show(main, "m_EFNodeIndex")
                                    Assert.True(ef.Visible)
                                    Assert.Equal(main.ChildSize, ef.Size)
                                End Sub)
@@ -156,8 +121,7 @@ Public Class RefineTests
     Public Sub VaryingBoundsWithoutAnIterationLimitAreRefused()
         OnUiThread("Bank.xml", Sub()
                                    Dim main As ArenaExplorerForm = RunBank(10, "(350, 300, 250) <= [Customers Served]", False)
-                                   Dim text As String = New Resources.ResourceManager("QualaVan.OptQuestNETApp.ArenaExplorerFormStrings", GetType(ExplorerForm).Assembly).GetString("STR_ERRVARBOUNDS")
-                                   Assert.Contains(text, Messages)
+                                   Assert.Contains(Strings("ArenaExplorerFormStrings", "STR_ERRVARBOUNDS"), Messages)
                                    Assert.Null(NodeForm(main, "m_EFNodeIndex"))
                                End Sub)
     End Sub

@@ -4,15 +4,9 @@ Imports System.Linq
 ''' <summary>The Responses node and its category and data-type nodes (OutputVariableListForm) and the array-element dialog.</summary>
 Public Class ResponsesTests
 
-    Private Shared Function Show(ByVal main As ArenaExplorerForm, ByVal node As TreeNode) As Form
-        CType(GetMember(main, "TreeView1"), TreeView).SelectedNode = node
-        Pump()
-        Return main.ActiveMdiChild
-    End Function
-
     Private Shared Function Outputs(ByVal f As OutputVariableListForm) As OutputVariable()
         Dim tag As Integer = GetMember(f, "TagColumn")
-        Return CType(GetMember(f, "m_GridData"), DataTable).Rows.Cast(Of DataRow).Select(Function(r) CType(r(tag), OutputVariable)).ToArray()
+        Return Rows(f).Select(Function(r) CType(r(tag), OutputVariable)).ToArray()
     End Function
 
     Private Shared Function Names(ByVal f As OutputVariableListForm) As String()
@@ -42,8 +36,7 @@ Public Class ResponsesTests
                                    Show(main, responses)
                                    ClickInclude(all, "Total Cost")
                                    ClickInclude(all, "QueueLength[1..3]")
-                                   CType(GetMember(main, "MenuAddConstraint"), MenuItem).PerformClick()
-                                   Pump()
+                                   Click(main, "MenuAddConstraint")
                                    Dim included = Outputs(all).Where(Function(o) o.Included).Select(Function(o) o.Name)
                                    Assert.Equal({"Total Cost"}, included)
                                    Dim editor As ConstraintForm = Application.OpenForms.OfType(Of ConstraintForm).Single()

@@ -8,56 +8,10 @@ Imports com.qualavan.optquest
 ''' </summary>
 Public Class RunTests
 
-    Private Shared Function Open(ByVal iterations As Integer, Optional ByVal withObjective As Boolean = True) As ArenaExplorerForm
-        Dim p As New ProblemDefinition
-        Dim sim As New SimulationIF(p)
-        sim.Connect() : sim.Init() : sim.LoadModelData()
-        For Each d As DecisionVariable In p.DecisionVars
-            If d.Name = "Teller" Then d.Included = True : d.LowerBound = 1 : d.UpperBound = 6 : d.SuggestedValue = 6
-            If d.Name = "MaxQueue" Then d.Included = True : d.LowerBound = 0 : d.UpperBound = 20 : d.SuggestedValue = 10
-        Next
-        For Each o As OutputVariable In p.OutputVars
-            o.Included = (o.Name = "Total Cost" OrElse o.Name = "Customers Served")
-        Next
-        Dim c As Constraint = p.AddConstraint()
-        c.Name = "Served" : c.Expression = "[Customers Served] >= 300" : c.Included = True
-        p.ValidateConstraint(c)
-        If withObjective Then
-            Dim ob As Objective = p.AddObjective()
-            ob.Name = "Cost" : ob.Expression = "[Total Cost]" : ob.Maximize = False : ob.Active = True
-            p.ValidateObjective(ob)
-        End If
-        p.Options.SolutionLogFilePath = Path.Combine(TempFolder(), "run.log")
-        p.Options.AutoStop = False
-        p.Options.IterationCountStop = True
-        p.Options.NumIterations = iterations
-        Dim file As String = Path.Combine(TempFolder(), "bank.opt")
-        OptFile.WriteOptFile(file, p)
-        Dim main As ArenaExplorerForm = StartMainWindow()
-        CallMember(main, "LoadOptFile", file)
-        Pump()
-        Return main
-    End Function
-
-    Private Shared Function Node(ByVal main As ExplorerForm, ByVal index As String) As Object
-        Return CType(GetMember(main, "m_Explorer"), Object).Item(CInt(GetMember(main, index)))
-    End Function
-
-    ''' <summary>Clicks the node in the tree and returns the window it shows.</summary>
-    Private Shared Function Show(ByVal main As ExplorerForm, ByVal index As String) As Form
-        CType(GetMember(main, "TreeView1"), TreeView).SelectedNode = Node(main, index).Node
-        Pump()
-        Return main.ActiveMdiChild
-    End Function
-
-    Private Shared Function Rows(ByVal f As Form) As DataRow()
-        Return CType(GetMember(f, "m_GridData"), DataTable).Rows.Cast(Of DataRow).ToArray()
-    End Function
-
     <Fact>
     Public Sub Options_AreSetInTheFormAndKeptInTheSavedFile()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = Open(50)
+                                   Dim main As ArenaExplorerForm = OpenProblem(BankProblem(50))
                                    Dim f As Form = Show(main, "m_OptionsNodeIndex")
                                    GetMember(f, "ChkNumIterations").Checked = False
                                    GetMember(f, "ChkSuggestedSols").Checked = True
@@ -99,10 +53,10 @@ Public Class RunTests
     <Fact>
     Public Sub Run_FillsTheProgressWindow_EndsWithTheBestFeasibleSolution_AndWritesTheLogs()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = Open(30)
+                                   Dim main As ArenaExplorerForm = OpenProblem(BankProblem(30))
                                    Click(Show(main, "m_OptionsNodeIndex"), "BtnOptimize")
                                    Dim opt As Optimization = GetMember(main, "m_opt")
-                                   Dim progress As Form = Node(main, "m_SolutionsNodeIndex").NodeForm
+                                   Dim progress As Form = NodeForm(main, "m_SolutionsNodeIndex")
                                    Assert.IsType(Of ArenaSolutionForm)(progress)
                                    Assert.Equal(30, opt.GetNumberofCompletedIterations())
                                    Assert.True(opt.IsBestFeasible())
@@ -126,7 +80,7 @@ Public Class RunTests
     <Fact>
     Public Sub Run_WithoutAnObjective_IsRefused()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = Open(10, withObjective:=False)
+                                   Dim main As ArenaExplorerForm = OpenProblem(BankProblem(10, withObjective:=False))
                                    Click(main, "MenuStartOpt")
                                    Assert.Contains(Strings("ArenaExplorerFormStrings", "STR_NOOBJECTIVE"), Messages)
                                    Assert.Null(GetMember(main, "m_opt"))
@@ -137,7 +91,7 @@ Public Class RunTests
     <Fact>
     Public Sub InvalidOptions_AreMarkedAndTheRunIsRefused()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = Open(10)
+                                   Dim main As ArenaExplorerForm = OpenProblem(BankProblem(10))
                                    Dim f As Form = Show(main, "m_OptionsNodeIndex")
                                    Dim errors As ErrorProvider = GetMember(f, "ErrProvider")
                                    Dim refused = Sub(control As String, key As String)
@@ -166,7 +120,7 @@ Public Class RunTests
     <Fact>
     Public Sub Stop_EndsTheRunEarly_AndTheBestSoFarIsShown()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = Open(1000)
+                                   Dim main As ArenaExplorerForm = OpenProblem(BankProblem(1000))
                                    Answer = DialogResult.Yes
                                    Dim stopper As New System.Windows.Forms.Timer With {.Interval = 500}
                                    AddHandler stopper.Tick, Sub()
@@ -180,7 +134,7 @@ Public Class RunTests
                                    Assert.InRange(opt.GetNumberofCompletedIterations(), 1, 999)
                                    Assert.True(opt.UserStoppedOpt)
                                    Assert.False(CType(GetMember(main, "m_simIF"), SimulationIF).StopOpt)
-                                   Assert.Equal(Strings("ArenaSolutionFormStrings", "STR_STOPPED"), GetMember(Node(main, "m_SolutionsNodeIndex").NodeForm, "TextStatus").Text)
+                                   Assert.Equal(Strings("ArenaSolutionFormStrings", "STR_STOPPED"), GetMember(NodeForm(main, "m_SolutionsNodeIndex"), "TextStatus").Text)
                                    Dim best As DataRow = Rows(main.ActiveMdiChild).First()
                                    Assert.Equal({1, opt.GetBestSolution().GetIteration()}, {CInt(best(0)), CInt(best(1))})
                                    Assert.True(GetMember(main, "MenuStartOpt").Enabled)
@@ -190,7 +144,7 @@ Public Class RunTests
     <Fact>
     Public Sub BestSolutions_AreRanked_OneOpensItsDetails_AndMoreIterationsContinueTheSearch()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = Open(20)
+                                   Dim main As ArenaExplorerForm = OpenProblem(BankProblem(20))
                                    Click(main, "MenuStartOpt")
                                    Dim opt As Optimization = GetMember(main, "m_opt")
                                    Dim post As Form = main.ActiveMdiChild
@@ -236,7 +190,7 @@ Public Class RunTests
     <Fact>
     Public Sub Print_PreviewsTheProgressBestSolutionsAndDetailsGrids()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = Open(10)
+                                   Dim main As ArenaExplorerForm = OpenProblem(BankProblem(10))
                                    Click(main, "MenuStartOpt")
                                    Dim previews As New List(Of Integer)
                                    Dim closer As New System.Windows.Forms.Timer With {.Interval = 100}
@@ -256,7 +210,7 @@ Public Class RunTests
                                    Show(main, "m_PostOptNodeIndex")
                                    Click(main, "MenuPrint")
                                    closer.Stop()
-                                   Assert.Equal({Rows(Node(main, "m_SolutionsNodeIndex").NodeForm).Length, 6, 10}, previews)
+                                   Assert.Equal({Rows(NodeForm(main, "m_SolutionsNodeIndex")).Length, 6, 10}, previews)
                                    Assert.Empty(Messages)
                                End Sub)
     End Sub

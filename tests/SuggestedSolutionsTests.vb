@@ -4,11 +4,9 @@ Imports System.Linq
 ''' <summary>The Suggested Solutions node (SuggestedSolutionsForm) and the solution editor (SolutionEditorForm).</summary>
 Public Class SuggestedSolutionsTests
 
-    Private Shared Function NewProblem(ByVal ParamArray controls() As String) As ArenaExplorerForm
-        Dim main As ArenaExplorerForm = StartMainWindow()
-        CType(GetMember(GetMember(main, "m_StartUpForm"), "NewButton"), Button).PerformClick()
-        Pump()
-        ' Includes through the Controls list, whose boxes are copied to the controls on leaving it.
+    ''' <summary>A new problem with the controls given included through the Controls list, whose boxes are copied to the controls on leaving it.</summary>
+    Private Shared Function NewProblemWith(ByVal ParamArray controls() As String) As ArenaExplorerForm
+        Dim main As ArenaExplorerForm = NewProblem()
         Dim vars As Form = main.ActiveMdiChild
         Dim grid As Object = GetMember(vars, "VarListGrid")
         For i As Integer = 0 To CType(GetMember(vars, "m_GridData"), DataTable).Rows.Count - 1
@@ -20,16 +18,6 @@ Public Class SuggestedSolutionsTests
         Return main
     End Function
 
-    Private Shared Function Show(ByVal main As ArenaExplorerForm, ByVal node As Integer) As Form
-        CType(GetMember(main, "TreeView1"), TreeView).SelectedNode = CType(GetMember(main, "TreeView1"), TreeView).Nodes(node)
-        Pump()
-        Return main.ActiveMdiChild
-    End Function
-
-    Private Shared Function Rows(ByVal list As SuggestedSolutionsForm) As DataRow()
-        Return CType(GetMember(list, "m_GridData"), DataTable).Rows.Cast(Of DataRow).ToArray()
-    End Function
-
     ''' <summary>The editor's value boxes by control name.</summary>
     Private Shared Function Boxes(ByVal editor As SolutionEditorForm) As Dictionary(Of String, TextBox)
         Return CType(GetMember(editor, "ValuesPanel"), Panel).Controls.OfType(Of TextBox).ToDictionary(Function(b) CType(b.Tag, DecisionVariable).Name)
@@ -38,7 +26,7 @@ Public Class SuggestedSolutionsTests
     <Fact>
     Public Sub ASolutionIsAddedWithValuesListedWithItsFeasibilityExcludedDeletedAndUndone()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = NewProblem("Teller", "MaxQueue")
+                                   Dim main As ArenaExplorerForm = NewProblemWith("Teller", "MaxQueue")
                                    Dim p As ProblemDefinition = main.OptProblem
                                    Dim list As SuggestedSolutionsForm = Show(main, 4)
                                    Dim con As Constraint = p.AddConstraint()
@@ -82,8 +70,7 @@ Public Class SuggestedSolutionsTests
                                    Click(list, "DeleteBtn")
                                    Assert.Empty(Rows(list))
                                    Assert.Equal(0, p.SuggestedSolutions.Count)
-                                   CType(GetMember(main, "UndoItem1"), MenuItem).PerformClick()
-                                   Pump()
+                                   Click(main, "UndoItem1")
                                    Assert.Same(sol, Rows(list).Single()(3))
                                    Assert.Same(sol, p.SuggestedSolutions(0))
 
@@ -100,7 +87,7 @@ Public Class SuggestedSolutionsTests
     <Fact>
     Public Sub ANewSolutionLeftByCancelOrNoIsDropped_AndUndoPutsBackAnEditedOnesValues()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = NewProblem("Teller")
+                                   Dim main As ArenaExplorerForm = NewProblemWith("Teller")
                                    Dim p As ProblemDefinition = main.OptProblem
                                    Dim list As SuggestedSolutionsForm = Show(main, 4)
                                    Click(list, "AddBtn")
@@ -126,8 +113,7 @@ Public Class SuggestedSolutionsTests
                                    Click(editor, "BtnOK")
                                    Assert.Equal(1.0, sol.GetValue(teller))
                                    Assert.Equal(1.0, Rows(list).Single()("Teller"))
-                                   CType(GetMember(main, "UndoItem1"), MenuItem).PerformClick()
-                                   Pump()
+                                   Click(main, "UndoItem1")
                                    Assert.Equal(2.0, sol.GetValue(teller))
                                    Assert.Equal(2.0, Rows(list).Single()("Teller"))
                                End Sub)
@@ -135,7 +121,7 @@ Public Class SuggestedSolutionsTests
     <Fact>
     Public Sub TheOptionsWindowShownAgainCountsTheIncludedSolutions()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = NewProblem("Teller")
+                                   Dim main As ArenaExplorerForm = NewProblemWith("Teller")
                                    Dim chk As CheckBox = CType(GetMember(Show(main, 5), "ChkSuggestedSols"), CheckBox)
                                    Assert.False(chk.Enabled)
                                    Show(main, 4)
@@ -143,6 +129,28 @@ Public Class SuggestedSolutionsTests
                                    Show(main, 5)
                                    Assert.True(chk.Enabled)
                                    Assert.Contains("(1)", chk.Text)
+                               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SuggestedSolutions_AreJudgedOnTheControlConstraints()
+        OnUiThread("Bank.xml", Sub()
+                                   Dim p As ProblemDefinition = BankProblem(1)
+                                   Dim c As Constraint = p.AddConstraint()
+                                   c.Expression = "[Teller] + [MaxQueue] <= 20" : c.Included = True
+                                   Dim ss As SuggestedSolution = p.AddSuggestedSolution()
+                                   ss.Included = True
+                                   For Each d As DecisionVariable In p.DecisionVars
+                                       If d.Included Then ss.SetValue(d, If(d.Name = "Teller", 6, 15))
+                                   Next
+                                   Assert.True(ss.ValidBounds())
+                                   p.ValidateUserSolutions()
+                                   Assert.Equal(SuggestedSolution.ConstraintFeasibleType.INFEASIBLE, ss.ConstraintFeasible)
+                                   ss.SetValue(p.FindVariableByName("MaxQueue"), 10)
+                                   Assert.True(ss.ValidBounds())
+                                   p.ValidateUserSolutions()
+                                   ' The control constraint holds; the one on a response waits for a run.
+                                   Assert.Equal(SuggestedSolution.ConstraintFeasibleType.UNDETERMINED, ss.ConstraintFeasible)
                                End Sub)
     End Sub
 End Class

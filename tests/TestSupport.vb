@@ -104,11 +104,78 @@ Public Module TestSupport
         Return main
     End Function
 
-    ''' <summary>Clicks a button of a window (by its field name) and lets the window react.</summary>
-    Public Sub Click(ByVal target As Object, ByVal button As String)
+    ''' <summary>Clicks a button of a window (by its field name), lets the window react, and returns the main window's active child.</summary>
+    Public Function Click(ByVal target As Object, ByVal button As String) As Form
         GetMember(target, button).PerformClick()
         Pump()
-    End Sub
+        Dim main As Form = If(TypeOf target Is ExplorerForm, target, If(TypeOf target Is Form, target.MdiParent, Nothing))
+        Return If(main Is Nothing, Nothing, main.ActiveMdiChild)
+    End Function
+
+    ''' <summary>
+    ''' Clicks a node of the main window's tree (a TreeNode, a top-level node's position, or the main window's
+    ''' field that keeps the node's index) and returns the window it shows.
+    ''' </summary>
+    Public Function Show(ByVal main As ExplorerForm, ByVal node As Object) As Form
+        Dim tree As TreeView = GetMember(main, "TreeView1")
+        If TypeOf node Is Integer Then node = tree.Nodes(node)
+        If TypeOf node Is String Then node = CType(GetMember(main, "m_Explorer"), Object).Item(CInt(GetMember(main, node))).Node
+        tree.SelectedNode = node
+        Pump()
+        Return main.ActiveMdiChild
+    End Function
+
+    ''' <summary>The window of the tree node whose index the main window keeps in the field given (Nothing: no such node).</summary>
+    Public Function NodeForm(ByVal main As ExplorerForm, ByVal index As String) As Form
+        Dim i As Integer = CInt(GetMember(main, index))
+        Return If(i < 0, Nothing, CType(GetMember(main, "m_Explorer"), Object).Item(i).NodeForm)
+    End Function
+
+    ''' <summary>The rows of a window's grid data.</summary>
+    Public Function Rows(ByVal f As Form) As DataRow()
+        Return CType(GetMember(f, "m_GridData"), DataTable).Rows.Cast(Of DataRow).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' The bank problem on the host stand-in's Bank model: Teller (1..6, start 6) and MaxQueue (0..20, start 10),
+    ''' the constraint Served given, cost minimized (unless withObjective is False), a log file, and a stop after
+    ''' the iterations given.
+    ''' </summary>
+    Public Function BankProblem(ByVal iterations As Integer, Optional ByVal constraint As String = "[Customers Served] >= 300", Optional ByVal withObjective As Boolean = True) As ProblemDefinition
+        Dim p As New ProblemDefinition
+        Dim sim As New SimulationIF(p)
+        sim.Connect() : sim.Init() : sim.LoadModelData()
+        For Each d As DecisionVariable In p.DecisionVars
+            If d.Name = "Teller" Then d.Included = True : d.LowerBound = 1 : d.UpperBound = 6 : d.SuggestedValue = 6
+            If d.Name = "MaxQueue" Then d.Included = True : d.LowerBound = 0 : d.UpperBound = 20 : d.SuggestedValue = 10
+        Next
+        For Each o As OutputVariable In p.OutputVars
+            o.Included = (o.Name = "Total Cost" OrElse o.Name = "Customers Served")
+        Next
+        Dim c As Constraint = p.AddConstraint()
+        c.Name = "Served" : c.Expression = constraint : c.Included = True
+        p.ValidateConstraint(c)
+        If withObjective Then
+            Dim ob As Objective = p.AddObjective()
+            ob.Name = "Cost" : ob.Expression = "[Total Cost]" : ob.Maximize = False : ob.Active = True
+            p.ValidateObjective(ob)
+        End If
+        p.Options.SolutionLogFilePath = Path.Combine(TempFolder(), "run.log")
+        p.Options.AutoStop = False
+        p.Options.IterationCountStop = True
+        p.Options.NumIterations = iterations
+        Return p
+    End Function
+
+    ''' <summary>Saves the problem and opens the file in a new main window.</summary>
+    Public Function OpenProblem(ByVal p As ProblemDefinition) As ArenaExplorerForm
+        Dim file As String = Path.Combine(TempFolder(), "bank.opt")
+        OptFile.WriteOptFile(file, p)
+        Dim main As ArenaExplorerForm = StartMainWindow()
+        CallMember(main, "LoadOptFile", file)
+        Pump()
+        Return main
+    End Function
 
     ''' <summary>A text of one of the program's string tables.</summary>
     Public Function Strings(ByVal table As String, ByVal key As String) As String

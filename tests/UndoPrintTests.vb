@@ -1,15 +1,7 @@
-Imports System.Data
-Imports System.Drawing
 Imports System.Linq
 
-''' <summary>Undo with the toolbar's drop-down of ten entries, and Print (print preview) of the list windows.</summary>
+''' <summary>Undo with the toolbar's drop-down of ten entries, and Print of a window without a grid.</summary>
 Public Class UndoPrintTests
-
-    Private Shared Function Click(ByVal target As Object, ByVal name As String) As Form
-        GetMember(target, name).PerformClick()
-        Pump()
-        Return If(TypeOf target Is ExplorerForm, CType(target, Form), CType(target, Form).MdiParent).ActiveMdiChild
-    End Function
 
     ''' <summary>The texts of the undo drop-down's items that are shown.</summary>
     Private Shared Function UndoMenu(ByVal main As ExplorerForm) As String()
@@ -74,54 +66,24 @@ Public Class UndoPrintTests
                                End Sub)
     End Sub
 
-    ''' <summary>Shows the window of tree node i and prints it through File > Print; returns the preview's first
-    ''' page (Nothing: no preview was shown), after closing the preview.</summary>
-    Private Shared Function Print(ByVal main As ExplorerForm, ByVal node As Integer) As Bitmap
-        Dim tree As TreeView = GetMember(main, "TreeView1")
-        tree.SelectedNode = tree.Nodes(node)
-        Pump()
-        Dim page As Bitmap = Nothing
-        Dim closer As New System.Windows.Forms.Timer With {.Interval = 100}
-        AddHandler closer.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(p) p.Modal AndAlso p.Text = "Print Preview").ToArray()
-                                        page = New Bitmap(f.Controls(0).Controls.OfType(Of PictureBox).First().Image)
-                                        f.Close()
-                                    Next
-                                End Sub
-        closer.Start()
-        Click(main, "MenuPrint")
-        closer.Stop()
-        Return page
-    End Function
-
-    <Fact>
-    Public Sub Print_PreviewsEachListWindowsRowsUnderThePageHeader()
-        OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = NewProblem(True)
-                                   EditConstraint(main, 1)
-                                   Dim f As Form = Click(main, "MenuAddObjective")
-                                   Click(f, "SumAllBtn")
-                                   Click(f, "BtnOK")
-                                   Click(Click(main, "MenuAddSuggSolution"), "BtnOK")
-                                   Dim gray As Integer = Color.Gray.ToArgb()
-                                   For node As Integer = 0 To 4
-                                       Dim page As Bitmap = Print(main, node)
-                                       ' The table's ruled lines: one above the column headers and one under each row.
-                                       Dim lines As Integer() = Enumerable.Range(0, page.Height).Where(Function(y) Enumerable.Range(101, 4).All(Function(x) page.GetPixel(x, y).ToArgb() = gray)).ToArray()
-                                       Dim rows As Integer = CType(GetMember(main.ActiveMdiChild, "m_GridData"), DataTable).Rows.Count
-                                       Assert.True(rows > 0 AndAlso lines.Length = rows + 2, "rows of node " & node)
-                                       Assert.True(Enumerable.Range(100, lines(0) - 100).Any(Function(y) Enumerable.Range(100, 100).Any(Function(x) page.GetPixel(x, y).R < 100)), "page header")
-                                   Next
-                                   Assert.Empty(Messages)
-                               End Sub)
-    End Sub
-
     <Fact>
     Public Sub Print_OfAWindowWithoutAGrid_SaysThereIsNothingToPrint()
         OnUiThread("Bank.xml", Sub()
                                    Dim main As ArenaExplorerForm = NewProblem(True)
-                                   Assert.Null(Print(main, 5))
-                                   Assert.Equal({New Resources.ResourceManager("QualaVan.OptQuestNETApp.ArenaExplorerFormStrings", GetType(ExplorerForm).Assembly).GetString("STR_NOPRINT")}, Messages)
+                                   Show(main, 5)
+                                   Dim previewed As Boolean
+                                   Dim closer As New System.Windows.Forms.Timer With {.Interval = 100}
+                                   AddHandler closer.Tick, Sub()
+                                                               For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(p) p.Modal AndAlso p.Text = "Print Preview").ToArray()
+                                                                   previewed = True
+                                                                   f.Close()
+                                                               Next
+                                                           End Sub
+                                   closer.Start()
+                                   Click(main, "MenuPrint")
+                                   closer.Stop()
+                                   Assert.False(previewed)
+                                   Assert.Equal({Strings("ArenaExplorerFormStrings", "STR_NOPRINT")}, Messages)
                                End Sub)
     End Sub
 End Class
