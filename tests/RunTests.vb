@@ -78,6 +78,25 @@ Public Class RunTests
     End Sub
 
     <Fact>
+    Public Sub RunOnlySuggestedSolutions_EvaluatesTheControlsOwnValuesAndEveryIncludedSolution()
+        OnUiThread("Bank.xml", Sub()
+                                   Dim p As ProblemDefinition = BankProblem(50)
+                                   For teller As Integer = 1 To 3
+                                       Dim ss As SuggestedSolution = p.AddSuggestedSolution()
+                                       ss.Included = True
+                                       ss.SetValue(p.FindVariableByName("Teller"), teller)
+                                       ss.SetValue(p.FindVariableByName("MaxQueue"), 5)
+                                       Assert.True(ss.ValidBounds())
+                                   Next
+                                   p.Options.RunSuggestedSolutions = True
+                                   Dim main As ArenaExplorerForm = OpenProblem(p)
+                                   Click(Show(main, "m_OptionsNodeIndex"), "BtnOptimize")
+                                   Assert.Equal(4, CType(GetMember(main, "m_opt"), Optimization).GetNumberofCompletedIterations())
+                                   Assert.Equal({1.0, 2.0, 3.0, 6.0}, Rows(main.ActiveMdiChild).Select(Function(r) CDbl(r("Teller"))).OrderBy(Function(x) x))
+                               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub Run_WithoutAnObjective_IsRefused()
         OnUiThread("Bank.xml", Sub()
                                    Dim main As ArenaExplorerForm = OpenProblem(BankProblem(10, withObjective:=False))
