@@ -11,9 +11,14 @@ Public Class AboutForm
         Dim asm As [Assembly] = GetType(AboutForm).Assembly
         Dim product As String = CType(Attribute.GetCustomAttribute(asm, GetType(AssemblyProductAttribute)), AssemblyProductAttribute).Product
         Dim copyright As String = CType(Attribute.GetCustomAttribute(asm, GetType(AssemblyCopyrightAttribute)), AssemblyCopyrightAttribute).Copyright
-        Dim info As New Label With {.Location = New Point(12, 12), .Size = New Size(336, 72), _
-            .Text = product & vbCrLf & "Version " & asm.GetName().Version.ToString() & vbCrLf & copyright}
-        Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Location = New Point(273, 92)}
+        Dim info As New Label
+        info.Location = New Point(12, 12)
+        info.Size = New Size(336, 72)
+        info.Text = product & vbCrLf & "Version " & asm.GetName().Version.ToString() & vbCrLf & copyright
+        Dim ok As New Button
+        ok.Text = "OK"
+        ok.DialogResult = DialogResult.OK
+        ok.Location = New Point(273, 92)
         Text = "About " & product
         ClientSize = New Size(360, 126)
         FormBorderStyle = FormBorderStyle.FixedDialog

@@ -78,7 +78,11 @@ Partial Public Class ConstraintForm
     Private Sub FillTreeNode(ByVal root As TreeNode, ByVal vars As IEnumerable)
         root.Nodes.Clear()
         For Each v As Object In vars
-            If v.Included Then root.Nodes.Add(New TreeNode(v.Name) With {.Tag = v.BracketedName})
+            If v.Included Then
+                Dim node As New TreeNode(v.Name)
+                node.Tag = v.BracketedName
+                root.Nodes.Add(node)
+            End If
         Next
         root.Expand()
     End Sub

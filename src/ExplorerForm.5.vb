@@ -19,111 +19,387 @@ Partial Public Class ExplorerForm
 
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container
-        Me.MenuNew = New MenuItem("&New", Nothing, Shortcut.CtrlN)
-        Me.MenuOpen = New MenuItem("&Open...", Nothing, Shortcut.CtrlO)
-        Me.MenuSeparator1 = New MenuItem("-")
-        Me.MenuSave = New MenuItem("&Save", Nothing, Shortcut.CtrlS)
-        Me.MenuSaveAs = New MenuItem("Save &As...")
-        Me.MenuSeparator2 = New MenuItem("-")
-        Me.MenuPrint = New MenuItem("&Print...", Nothing, Shortcut.CtrlP)
-        Me.MenuSeparator3 = New MenuItem("-")
-        Me.MenuRecentFile1 = New MenuItem
-        Me.MenuRecentFile2 = New MenuItem
-        Me.MenuRecentFile3 = New MenuItem
-        Me.MenuRecentFile4 = New MenuItem
-        Me.MenuItem3 = New MenuItem("-")
-        Me.MenuClose = New MenuItem("E&xit")
-        Me.MenuFile = New MenuItem("&File", New MenuItem() {Me.MenuNew, Me.MenuOpen, Me.MenuSeparator1, Me.MenuSave, Me.MenuSaveAs, _
-            Me.MenuSeparator2, Me.MenuPrint, Me.MenuSeparator3, Me.MenuRecentFile1, Me.MenuRecentFile2, Me.MenuRecentFile3, _
-            Me.MenuRecentFile4, Me.MenuItem3, Me.MenuClose})
-        Me.MenuCut = New MenuItem("Cu&t")
-        Me.MenuCopy = New MenuItem("&Copy")
-        Me.MenuPaste = New MenuItem("&Paste")
-        Me.MenuEdit = New MenuItem("&Edit", New MenuItem() {Me.MenuCut, Me.MenuCopy, Me.MenuPaste})
-        Me.MenuVeiwDecVars = New MenuItem
-        Me.MenuViewOutVars = New MenuItem
-        Me.MenuViewConstraints = New MenuItem
-        Me.MenuViewObjectives = New MenuItem
-        Me.MenuViewOptions = New MenuItem
-        Me.MenuViewSuggSol = New MenuItem("&Suggested Solutions")
-        Me.MenuViewSolutions = New MenuItem
-        Me.MenuView = New MenuItem("&View", New MenuItem() {Me.MenuVeiwDecVars, Me.MenuViewOutVars, Me.MenuViewConstraints, _
-            Me.MenuViewObjectives, Me.MenuViewOptions, Me.MenuViewSuggSol, Me.MenuViewSolutions})
-        Me.MenuAddConstraint = New MenuItem("&Constraint")
-        Me.MenuAddObjective = New MenuItem("&Objective")
-        Me.MenuAddSuggSolution = New MenuItem("&Suggested Solution")
-        Me.MenuAdd = New MenuItem("&Add", New MenuItem() {Me.MenuAddConstraint, Me.MenuAddObjective, Me.MenuAddSuggSolution})
-        Me.MenuStartOpt = New MenuItem("&Start Optimization")
-        Me.MenuStopOpt = New MenuItem("S&top Optimization")
-        Me.MenuStartAdvOpt = New MenuItem("&Refine Solutions")
-        Me.MenuRun = New MenuItem("&Run", New MenuItem() {Me.MenuStartOpt, Me.MenuStopOpt, Me.MenuStartAdvOpt})
-        Me.MenuHelpTopics = New MenuItem("Help &Topics")
-        Me.MenuHelpContents = New MenuItem("&Contents")
-        Me.MenuSeparator4 = New MenuItem("-")
-        Me.MenuAbout = New MenuItem("&About...")
-        Me.MenuHelp = New MenuItem("&Help", New MenuItem() {Me.MenuHelpTopics, Me.MenuHelpContents, Me.MenuSeparator4, Me.MenuAbout})
-        Me.MainMenu = New MainMenu(New MenuItem() {Me.MenuFile, Me.MenuEdit, Me.MenuView, Me.MenuAdd, Me.MenuRun, Me.MenuHelp})
-        Me.UndoItem1 = New MenuItem
-        Me.UndoItem2 = New MenuItem
-        Me.UndoItem3 = New MenuItem
-        Me.UndoItem4 = New MenuItem
-        Me.UndoItem5 = New MenuItem
-        Me.UndoItem6 = New MenuItem
-        Me.UndoItem7 = New MenuItem
-        Me.UndoItem8 = New MenuItem
-        Me.UndoItem9 = New MenuItem
-        Me.UndoItem10 = New MenuItem
-        Me.UndoContextMenu = New ContextMenu(New MenuItem() {Me.UndoItem1, Me.UndoItem2, Me.UndoItem3, Me.UndoItem4, Me.UndoItem5, _
-            Me.UndoItem6, Me.UndoItem7, Me.UndoItem8, Me.UndoItem9, Me.UndoItem10})
-        Me.MenuItemExpand = New MenuItem("&Expand")
-        Me.MenuItemCollapse = New MenuItem("&Collapse")
-        Me.MenuItemAddNew = New MenuItem("&Add New")
-        Me.MenuItemDelete = New MenuItem("&Delete")
-        Me.TreeContextMenu = New ContextMenu(New MenuItem() {Me.MenuItemExpand, Me.MenuItemCollapse, Me.MenuItemAddNew, Me.MenuItemDelete})
+        Me.MainMenu = New System.Windows.Forms.MainMenu
+        Me.MenuFile = New System.Windows.Forms.MenuItem
+        Me.MenuNew = New System.Windows.Forms.MenuItem
+        Me.MenuOpen = New System.Windows.Forms.MenuItem
+        Me.MenuSeparator1 = New System.Windows.Forms.MenuItem
+        Me.MenuSave = New System.Windows.Forms.MenuItem
+        Me.MenuSaveAs = New System.Windows.Forms.MenuItem
+        Me.MenuSeparator2 = New System.Windows.Forms.MenuItem
+        Me.MenuPrint = New System.Windows.Forms.MenuItem
+        Me.MenuSeparator3 = New System.Windows.Forms.MenuItem
+        Me.MenuRecentFile1 = New System.Windows.Forms.MenuItem
+        Me.MenuRecentFile2 = New System.Windows.Forms.MenuItem
+        Me.MenuRecentFile3 = New System.Windows.Forms.MenuItem
+        Me.MenuRecentFile4 = New System.Windows.Forms.MenuItem
+        Me.MenuItem3 = New System.Windows.Forms.MenuItem
+        Me.MenuClose = New System.Windows.Forms.MenuItem
+        Me.MenuEdit = New System.Windows.Forms.MenuItem
+        Me.MenuCut = New System.Windows.Forms.MenuItem
+        Me.MenuCopy = New System.Windows.Forms.MenuItem
+        Me.MenuPaste = New System.Windows.Forms.MenuItem
+        Me.MenuView = New System.Windows.Forms.MenuItem
+        Me.MenuVeiwDecVars = New System.Windows.Forms.MenuItem
+        Me.MenuViewOutVars = New System.Windows.Forms.MenuItem
+        Me.MenuViewConstraints = New System.Windows.Forms.MenuItem
+        Me.MenuViewObjectives = New System.Windows.Forms.MenuItem
+        Me.MenuViewOptions = New System.Windows.Forms.MenuItem
+        Me.MenuViewSuggSol = New System.Windows.Forms.MenuItem
+        Me.MenuViewSolutions = New System.Windows.Forms.MenuItem
+        Me.MenuAdd = New System.Windows.Forms.MenuItem
+        Me.MenuAddConstraint = New System.Windows.Forms.MenuItem
+        Me.MenuAddObjective = New System.Windows.Forms.MenuItem
+        Me.MenuAddSuggSolution = New System.Windows.Forms.MenuItem
+        Me.MenuRun = New System.Windows.Forms.MenuItem
+        Me.MenuStartOpt = New System.Windows.Forms.MenuItem
+        Me.MenuStopOpt = New System.Windows.Forms.MenuItem
+        Me.MenuStartAdvOpt = New System.Windows.Forms.MenuItem
+        Me.MenuHelp = New System.Windows.Forms.MenuItem
+        Me.MenuHelpTopics = New System.Windows.Forms.MenuItem
+        Me.MenuHelpContents = New System.Windows.Forms.MenuItem
+        Me.MenuSeparator4 = New System.Windows.Forms.MenuItem
+        Me.MenuAbout = New System.Windows.Forms.MenuItem
+        Me.UndoContextMenu = New System.Windows.Forms.ContextMenu
+        Me.UndoItem1 = New System.Windows.Forms.MenuItem
+        Me.UndoItem2 = New System.Windows.Forms.MenuItem
+        Me.UndoItem3 = New System.Windows.Forms.MenuItem
+        Me.UndoItem4 = New System.Windows.Forms.MenuItem
+        Me.UndoItem5 = New System.Windows.Forms.MenuItem
+        Me.UndoItem6 = New System.Windows.Forms.MenuItem
+        Me.UndoItem7 = New System.Windows.Forms.MenuItem
+        Me.UndoItem8 = New System.Windows.Forms.MenuItem
+        Me.UndoItem9 = New System.Windows.Forms.MenuItem
+        Me.UndoItem10 = New System.Windows.Forms.MenuItem
+        Me.TreeContextMenu = New System.Windows.Forms.ContextMenu
+        Me.MenuItemExpand = New System.Windows.Forms.MenuItem
+        Me.MenuItemCollapse = New System.Windows.Forms.MenuItem
+        Me.MenuItemAddNew = New System.Windows.Forms.MenuItem
+        Me.MenuItemDelete = New System.Windows.Forms.MenuItem
+        Me.ImageListToolBar = New System.Windows.Forms.ImageList(Me.components)
+        Me.ImageList1 = New System.Windows.Forms.ImageList(Me.components)
+        Me.ToolBarMain = New System.Windows.Forms.ToolBar
+        Me.NewButton = New System.Windows.Forms.ToolBarButton
+        Me.OpenButton = New System.Windows.Forms.ToolBarButton
+        Me.SaveButton = New System.Windows.Forms.ToolBarButton
+        Me.Separator1 = New System.Windows.Forms.ToolBarButton
+        Me.CutButton = New System.Windows.Forms.ToolBarButton
+        Me.CopyButton = New System.Windows.Forms.ToolBarButton
+        Me.PasteButton = New System.Windows.Forms.ToolBarButton
+        Me.Separator2 = New System.Windows.Forms.ToolBarButton
+        Me.UndoButton = New System.Windows.Forms.ToolBarButton
+        Me.Separator3 = New System.Windows.Forms.ToolBarButton
+        Me.StartOptButton = New System.Windows.Forms.ToolBarButton
+        Me.StopOptButton = New System.Windows.Forms.ToolBarButton
+        Me.AdvOptButton = New System.Windows.Forms.ToolBarButton
+        Me.Separator4 = New System.Windows.Forms.ToolBarButton
+        Me.HelpBarButton = New System.Windows.Forms.ToolBarButton
+        Me.Panel1 = New System.Windows.Forms.Panel
+        Me.Panel2 = New System.Windows.Forms.Panel
+        Me.TreeView1 = New System.Windows.Forms.TreeView
+        Me.Splitter1 = New System.Windows.Forms.Splitter
+        Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
+        Me.SuspendLayout()
+        '
+        'MainMenu
+        '
+        Me.MainMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuFile, Me.MenuEdit, Me.MenuView, Me.MenuAdd, _
+            Me.MenuRun, Me.MenuHelp})
+        '
+        'MenuFile
+        '
+        Me.MenuFile.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuNew, Me.MenuOpen, Me.MenuSeparator1, _
+            Me.MenuSave, Me.MenuSaveAs, Me.MenuSeparator2, Me.MenuPrint, Me.MenuSeparator3, Me.MenuRecentFile1, _
+            Me.MenuRecentFile2, Me.MenuRecentFile3, Me.MenuRecentFile4, Me.MenuItem3, Me.MenuClose})
+        Me.MenuFile.Text = "&File"
+        '
+        'MenuNew
+        '
+        Me.MenuNew.Shortcut = System.Windows.Forms.Shortcut.CtrlN
+        Me.MenuNew.Text = "&New"
+        '
+        'MenuOpen
+        '
+        Me.MenuOpen.Shortcut = System.Windows.Forms.Shortcut.CtrlO
+        Me.MenuOpen.Text = "&Open..."
+        '
+        'MenuSeparator1
+        '
+        Me.MenuSeparator1.Text = "-"
+        '
+        'MenuSave
+        '
+        Me.MenuSave.Shortcut = System.Windows.Forms.Shortcut.CtrlS
+        Me.MenuSave.Text = "&Save"
+        '
+        'MenuSaveAs
+        '
+        Me.MenuSaveAs.Text = "Save &As..."
+        '
+        'MenuSeparator2
+        '
+        Me.MenuSeparator2.Text = "-"
+        '
+        'MenuPrint
+        '
+        Me.MenuPrint.Shortcut = System.Windows.Forms.Shortcut.CtrlP
+        Me.MenuPrint.Text = "&Print..."
+        '
+        'MenuSeparator3
+        '
+        Me.MenuSeparator3.Text = "-"
+        '
+        'MenuItem3
+        '
+        Me.MenuItem3.Text = "-"
+        '
+        'MenuClose
+        '
+        Me.MenuClose.Text = "E&xit"
+        '
+        'MenuEdit
+        '
+        Me.MenuEdit.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuCut, Me.MenuCopy, Me.MenuPaste})
+        Me.MenuEdit.Text = "&Edit"
+        '
+        'MenuCut
+        '
+        Me.MenuCut.Text = "Cu&t"
+        '
+        'MenuCopy
+        '
+        Me.MenuCopy.Text = "&Copy"
+        '
+        'MenuPaste
+        '
+        Me.MenuPaste.Text = "&Paste"
+        '
+        'MenuView
+        '
+        Me.MenuView.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuVeiwDecVars, Me.MenuViewOutVars, _
+            Me.MenuViewConstraints, Me.MenuViewObjectives, Me.MenuViewOptions, Me.MenuViewSuggSol, Me.MenuViewSolutions})
+        Me.MenuView.Text = "&View"
+        '
+        'MenuViewSuggSol
+        '
+        Me.MenuViewSuggSol.Text = "&Suggested Solutions"
+        '
+        'MenuAdd
+        '
+        Me.MenuAdd.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuAddConstraint, Me.MenuAddObjective, _
+            Me.MenuAddSuggSolution})
+        Me.MenuAdd.Text = "&Add"
+        '
+        'MenuAddConstraint
+        '
+        Me.MenuAddConstraint.Text = "&Constraint"
+        '
+        'MenuAddObjective
+        '
+        Me.MenuAddObjective.Text = "&Objective"
+        '
+        'MenuAddSuggSolution
+        '
+        Me.MenuAddSuggSolution.Text = "&Suggested Solution"
+        '
+        'MenuRun
+        '
+        Me.MenuRun.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuStartOpt, Me.MenuStopOpt, Me.MenuStartAdvOpt})
+        Me.MenuRun.Text = "&Run"
+        '
+        'MenuStartOpt
+        '
+        Me.MenuStartOpt.Text = "&Start Optimization"
+        '
+        'MenuStopOpt
+        '
+        Me.MenuStopOpt.Text = "S&top Optimization"
+        '
+        'MenuStartAdvOpt
+        '
+        Me.MenuStartAdvOpt.Text = "&Refine Solutions"
+        '
+        'MenuHelp
+        '
+        Me.MenuHelp.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuHelpTopics, Me.MenuHelpContents, _
+            Me.MenuSeparator4, Me.MenuAbout})
+        Me.MenuHelp.Text = "&Help"
+        '
+        'MenuHelpTopics
+        '
+        Me.MenuHelpTopics.Text = "Help &Topics"
+        '
+        'MenuHelpContents
+        '
+        Me.MenuHelpContents.Text = "&Contents"
+        '
+        'MenuSeparator4
+        '
+        Me.MenuSeparator4.Text = "-"
+        '
+        'MenuAbout
+        '
+        Me.MenuAbout.Text = "&About..."
+        '
+        'UndoContextMenu
+        '
+        Me.UndoContextMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.UndoItem1, Me.UndoItem2, Me.UndoItem3, _
+            Me.UndoItem4, Me.UndoItem5, Me.UndoItem6, Me.UndoItem7, Me.UndoItem8, Me.UndoItem9, Me.UndoItem10})
+        '
+        'TreeContextMenu
+        '
+        Me.TreeContextMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuItemExpand, Me.MenuItemCollapse, _
+            Me.MenuItemAddNew, Me.MenuItemDelete})
+        '
+        'MenuItemExpand
+        '
+        Me.MenuItemExpand.Text = "&Expand"
+        '
+        'MenuItemCollapse
+        '
+        Me.MenuItemCollapse.Text = "&Collapse"
+        '
+        'MenuItemAddNew
+        '
+        Me.MenuItemAddNew.Text = "&Add New"
+        '
+        'MenuItemDelete
+        '
+        Me.MenuItemDelete.Text = "&Delete"
+        '
+        'ImageListToolBar
+        '
         ' Missing art: both image lists hold blank placeholder images.
-        Me.ImageListToolBar = New ImageList(Me.components)
-        Me.ImageList1 = New ImageList(Me.components)
         For i As Integer = 0 To 10
-            Me.ImageListToolBar.Images.Add(New Bitmap(16, 16))
+            Me.ImageListToolBar.Images.Add(New System.Drawing.Bitmap(16, 16))
         Next
-        Me.ImageList1.Images.Add(New Bitmap(16, 16))
-        Me.NewButton = New ToolBarButton With {.ImageIndex = 0, .ToolTipText = "New"}
-        Me.OpenButton = New ToolBarButton With {.ImageIndex = 1, .ToolTipText = "Open"}
-        Me.SaveButton = New ToolBarButton With {.ImageIndex = 2, .ToolTipText = "Save"}
-        Me.Separator1 = New ToolBarButton With {.Style = ToolBarButtonStyle.Separator}
-        Me.CutButton = New ToolBarButton With {.ImageIndex = 3, .ToolTipText = "Cut"}
-        Me.CopyButton = New ToolBarButton With {.ImageIndex = 4, .ToolTipText = "Copy"}
-        Me.PasteButton = New ToolBarButton With {.ImageIndex = 5, .ToolTipText = "Paste"}
-        Me.Separator2 = New ToolBarButton With {.Style = ToolBarButtonStyle.Separator}
-        Me.UndoButton = New ToolBarButton With {.ImageIndex = 6, .ToolTipText = "Undo", _
-            .Style = ToolBarButtonStyle.DropDownButton, .DropDownMenu = Me.UndoContextMenu}
-        Me.Separator3 = New ToolBarButton With {.Style = ToolBarButtonStyle.Separator}
-        Me.StartOptButton = New ToolBarButton With {.ImageIndex = 7, .ToolTipText = "Start Optimization"}
-        Me.StopOptButton = New ToolBarButton With {.ImageIndex = 8, .ToolTipText = "Stop Optimization"}
-        Me.AdvOptButton = New ToolBarButton With {.ImageIndex = 9, .ToolTipText = "Refine Solutions"}
-        Me.Separator4 = New ToolBarButton With {.Style = ToolBarButtonStyle.Separator}
-        Me.HelpBarButton = New ToolBarButton With {.ImageIndex = 10, .ToolTipText = "Help"}
-        Me.ToolBarMain = New ToolBar With {.DropDownArrows = True, _
-            .ImageList = Me.ImageListToolBar, .ShowToolTips = True}
-        Me.ToolBarMain.Buttons.AddRange(New ToolBarButton() {Me.NewButton, Me.OpenButton, Me.SaveButton, Me.Separator1, _
-            Me.CutButton, Me.CopyButton, Me.PasteButton, Me.Separator2, Me.UndoButton, Me.Separator3, _
+        '
+        'ImageList1
+        '
+        Me.ImageList1.Images.Add(New System.Drawing.Bitmap(16, 16))
+        '
+        'ToolBarMain
+        '
+        Me.ToolBarMain.Buttons.AddRange(New System.Windows.Forms.ToolBarButton() {Me.NewButton, Me.OpenButton, Me.SaveButton, _
+            Me.Separator1, Me.CutButton, Me.CopyButton, Me.PasteButton, Me.Separator2, Me.UndoButton, Me.Separator3, _
             Me.StartOptButton, Me.StopOptButton, Me.AdvOptButton, Me.Separator4, Me.HelpBarButton})
+        Me.ToolBarMain.DropDownArrows = True
+        Me.ToolBarMain.ImageList = Me.ImageListToolBar
+        Me.ToolBarMain.ShowToolTips = True
+        '
+        'NewButton
+        '
+        Me.NewButton.ImageIndex = 0
+        Me.NewButton.ToolTipText = "New"
+        '
+        'OpenButton
+        '
+        Me.OpenButton.ImageIndex = 1
+        Me.OpenButton.ToolTipText = "Open"
+        '
+        'SaveButton
+        '
+        Me.SaveButton.ImageIndex = 2
+        Me.SaveButton.ToolTipText = "Save"
+        '
+        'Separator1
+        '
+        Me.Separator1.Style = System.Windows.Forms.ToolBarButtonStyle.Separator
+        '
+        'CutButton
+        '
+        Me.CutButton.ImageIndex = 3
+        Me.CutButton.ToolTipText = "Cut"
+        '
+        'CopyButton
+        '
+        Me.CopyButton.ImageIndex = 4
+        Me.CopyButton.ToolTipText = "Copy"
+        '
+        'PasteButton
+        '
+        Me.PasteButton.ImageIndex = 5
+        Me.PasteButton.ToolTipText = "Paste"
+        '
+        'Separator2
+        '
+        Me.Separator2.Style = System.Windows.Forms.ToolBarButtonStyle.Separator
+        '
+        'UndoButton
+        '
+        Me.UndoButton.DropDownMenu = Me.UndoContextMenu
+        Me.UndoButton.ImageIndex = 6
+        Me.UndoButton.Style = System.Windows.Forms.ToolBarButtonStyle.DropDownButton
+        Me.UndoButton.ToolTipText = "Undo"
+        '
+        'Separator3
+        '
+        Me.Separator3.Style = System.Windows.Forms.ToolBarButtonStyle.Separator
+        '
+        'StartOptButton
+        '
+        Me.StartOptButton.ImageIndex = 7
+        Me.StartOptButton.ToolTipText = "Start Optimization"
+        '
+        'StopOptButton
+        '
+        Me.StopOptButton.ImageIndex = 8
+        Me.StopOptButton.ToolTipText = "Stop Optimization"
+        '
+        'AdvOptButton
+        '
+        Me.AdvOptButton.ImageIndex = 9
+        Me.AdvOptButton.ToolTipText = "Refine Solutions"
+        '
+        'Separator4
+        '
+        Me.Separator4.Style = System.Windows.Forms.ToolBarButtonStyle.Separator
+        '
+        'HelpBarButton
+        '
+        Me.HelpBarButton.ImageIndex = 10
+        Me.HelpBarButton.ToolTipText = "Help"
+        '
+        'Panel1
+        '
         ' Left of the MDI client: Panel1 (margin), TreeView1, Splitter1; Panel2 is a rule along the
         ' bottom. ResizeForms takes the child width from Splitter1's right edge and the height below
         ' the toolbar less 5 pixels, which the bottom rule and the client's border use up.
-        Me.Panel1 = New Panel With {.Dock = DockStyle.Left, .Width = 2}
-        Me.Panel2 = New Panel With {.Dock = DockStyle.Bottom, .Height = 1}
-        Me.TreeView1 = New TreeView With {.Dock = DockStyle.Left, .Width = 220, .HideSelection = False, _
-            .ContextMenu = Me.TreeContextMenu, .ImageList = Me.ImageList1}
-        Me.Splitter1 = New Splitter With {.Dock = DockStyle.Left, .Width = 3, .MinSize = 100}
-        Me.ToolTip1 = New ToolTip(Me.components)
-        Me.SuspendLayout()
-        Me.ClientSize = New Size(900, 640)
-        Me.Controls.AddRange(New Control() {Me.Splitter1, Me.TreeView1, Me.Panel1, Me.Panel2, Me.ToolBarMain})
+        Me.Panel1.Dock = System.Windows.Forms.DockStyle.Left
+        Me.Panel1.Width = 2
+        '
+        'Panel2
+        '
+        Me.Panel2.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.Panel2.Height = 1
+        '
+        'TreeView1
+        '
+        Me.TreeView1.ContextMenu = Me.TreeContextMenu
+        Me.TreeView1.Dock = System.Windows.Forms.DockStyle.Left
+        Me.TreeView1.HideSelection = False
+        Me.TreeView1.ImageList = Me.ImageList1
+        Me.TreeView1.Width = 220
+        '
+        'Splitter1
+        '
+        Me.Splitter1.Dock = System.Windows.Forms.DockStyle.Left
+        Me.Splitter1.MinSize = 100
+        Me.Splitter1.Width = 3
+        '
+        'ExplorerForm
+        '
+        Me.ClientSize = New System.Drawing.Size(900, 640)
+        Me.Controls.Add(Me.Splitter1)
+        Me.Controls.Add(Me.TreeView1)
+        Me.Controls.Add(Me.Panel1)
+        Me.Controls.Add(Me.Panel2)
+        Me.Controls.Add(Me.ToolBarMain)
         Me.IsMdiContainer = True
         Me.Menu = Me.MainMenu
         Me.ResumeLayout(False)
         Me.PerformLayout()
+
     End Sub
 
 #End Region

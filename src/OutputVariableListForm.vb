@@ -53,7 +53,7 @@ Public Class OutputVariableListForm
 
     Protected Overridable ReadOnly Property MyStrings() As String
         Get
-            Return "QualaVan.OptQuestNETApp.ArenaOutputVariableListFormStrings"
+            Return "QualaVan.OptQuestNETApp.OutputVariableListFormStrings"
         End Get
     End Property
 
@@ -80,11 +80,11 @@ Public Class OutputVariableListForm
     End Sub
 
     Public Overridable Sub AddOutputVariableToList(ByVal outvar As OutputVariable)
-        ' Deliberately empty
+        ' Do nothing in base class
     End Sub
 
     Protected Overridable Sub InitForm()
-        ' Deliberately empty
+        ' Do nothing in base class
     End Sub
 
     Protected Overridable Sub SetGridProperties()
@@ -110,15 +110,15 @@ Public Class OutputVariableListForm
     End Sub
 
     Protected Overridable Sub GridSelectChange()
-        ' Deliberately empty
+        ' Do nothing in base class
     End Sub
 
     Protected Overridable Sub CellStyle(ByVal e As FetchCellStyleEventArgs)
-        ' Deliberately empty
+        ' Do nothing in base class
     End Sub
 
     Protected Overridable Sub AddArrayElement()
-        ' Deliberately empty
+        ' Do nothing in base class
     End Sub
 
 #End Region

@@ -96,16 +96,24 @@ Partial Public Class VariableForm : Inherits System.Windows.Forms.Form
     End Sub
 
     ''' <summary>
-    ''' Derived forms override this to adjust fields for their simulation; the base only
-    ''' rearranges the name display for list mode.
+    ''' Derived forms override this to adjust fields for their simulation; the base arranges the
+    ''' name display: for a list it hides the name label and widens the name box into its place,
+    ''' for one variable it shows the label and puts the box back beside it.
     ''' </summary>
     Protected Overridable Sub SetSimulationSpecificFields()
-        ' The list text box takes over the hidden label's space so long name lists have more room,
-        ' and lines up with the description box again when one variable is edited.
-        NameLbl.Visible = m_varList Is Nothing
-        Dim left As Integer = If(m_varList Is Nothing, DescrText.Left, NameLbl.Left)
-        NameListText.Width += NameListText.Left - left
-        NameListText.Left = left
+        If m_varList Is Nothing = False Then
+            NameLbl.Visible = False
+            ' The list text box takes over the hidden label's space and position so long name
+            ' lists have more room.
+            NameListText.Width += NameLbl.Width
+            NameListText.Location = New System.Drawing.Point(NameLbl.Location.X, NameLbl.Location.Y)
+        Else
+            ' The same form may have shown a list before: the box lines up with the description
+            ' box again.
+            NameLbl.Visible = True
+            NameListText.Location = New System.Drawing.Point(DescrText.Location.X, NameLbl.Location.Y)
+            NameListText.Width = DescrText.Width
+        End If
     End Sub
 
     Public Function FormHasErrors() As Boolean
