@@ -46,11 +46,11 @@ Public Class DisplayOneSolutionForm
                 If c.Included Then
                     Dim ok As Boolean = sol.IsFeasible(c.OptQuestConstraint)
                     feasible = feasible AndAlso ok
-                    m_GridData.Rows.Add(names.GetString("STR_CONSTRAINT"), c.Name, names.GetString(If(ok, "STR_CONSFEASIBLE", "STR_CONSINFEASIBLE")))
+                    m_GridData.Rows.Add(names.GetString("STR_CONSTRAINT"), c.Name, names.GetString(IIf(ok, "STR_CONSFEASIBLE", "STR_CONSINFEASIBLE")))
                 End If
             Next
 
-            LabelTitle.Text = String.Format(names.GetString("STR_TITLE"), rank, sol.GetIteration(), names.GetString(If(feasible, "STR_FEASIBLE", "STR_INFEASIBLE")))
+            LabelTitle.Text = String.Format(names.GetString("STR_TITLE"), rank, sol.GetIteration(), names.GetString(IIf(feasible, "STR_FEASIBLE", "STR_INFEASIBLE")))
             SolutionGrid.DataSource = m_GridData
             Grid.ColumnAutoSize(SolutionGrid)
         Catch ex As Exception

@@ -78,7 +78,7 @@ Public Class EfficientFrontierForm
             If best Is Nothing Then Return
             Dim row As DataRow = m_GridData.Rows(m_point - 1)
             row.Item(2) = best.GetObjectiveValue()
-            row.Item(3) = names.GetString(If(m_opt.IsBestFeasible(), "STR_YES", "STR_NO"))
+            row.Item(3) = names.GetString(IIf(m_opt.IsBestFeasible(), "STR_YES", "STR_NO"))
             Grid.ColumnAutoSize(EFGrid)
         Catch ex As Exception
             OptQuestEx.ShowException(ex)

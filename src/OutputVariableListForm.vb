@@ -243,7 +243,7 @@ Public Class OutputVariableListForm
                 ElseIf (Control.ModifierKeys And Keys.Shift) > 0 AndAlso .Count > 0 Then
                     Dim Anchor As Integer = .Item(0)
                     .Clear()
-                    For Idx As Integer = Anchor To Target Step If(Target < Anchor, -1, 1)
+                    For Idx As Integer = Anchor To Target Step CInt(IIf(Target < Anchor, -1, 1))
                         .Add(Idx)
                     Next
                 Else

@@ -65,7 +65,7 @@ Public Class PostOptimizationForm
                 row.Item(0) = rank
                 row.Item(1) = sol.GetIteration()
                 row.Item(2) = sol.GetObjectiveValue()
-                row.Item(3) = names.GetString(If(feasible, "STR_YES", "STR_NO"))
+                row.Item(3) = names.GetString(IIf(feasible, "STR_YES", "STR_NO"))
                 Dim col As Integer = 4
                 For Each var As DecisionVariable In m_Problem.DecisionVars
                     If var.Included Then

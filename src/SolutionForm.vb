@@ -91,7 +91,7 @@ Public Class SolutionForm
             End If
             If Not best Is Nothing Then
                 TextBest.Text = best.GetObjectiveValue().ToString()
-                TextFeasible.Text = names.GetString(If(m_opt.IsBestFeasible(), "STR_FEASIBLE", "STR_INFEASIBLE"))
+                TextFeasible.Text = names.GetString(IIf(m_opt.IsBestFeasible(), "STR_FEASIBLE", "STR_INFEASIBLE"))
             End If
             Update()
         Catch ex As Exception
