@@ -102,6 +102,7 @@ Public Class ArenaExplorerForm
 				Dim eNode As New ExplorerNode
 				eNode.Node = subNode
 				eNode.NodeForm = New ArenaVariableListForm(Me, st)
+				CType(eNode.NodeForm, VariableListForm).Variables = m_ProblemDefn.DecisionVars
 				' Appending leaves earlier entries, and indices such as m_VariablesNodeIndex,
 				' where they are.
 				m_Explorer.Add(eNode)

@@ -24,6 +24,23 @@ Partial Public Class ExplorerForm
 
 #Region "Editor Window Routines"
 
+    ' Mono offers a mnemonic to every page, also to those behind the current one: only the current page takes it.
+    Protected Overrides Function ProcessMnemonic(ByVal charCode As Char) As Boolean
+        If ActiveMdiChild Is Nothing Then Return MyBase.ProcessMnemonic(charCode)
+        Return CBool(GetType(Control).GetMethod("ProcessMnemonic", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(ActiveMdiChild, New Object() {charCode}))
+    End Function
+
+    ' Mono's menu runs an item from its key (Alt+F, A) yet calls the key unused, so it goes on as a character
+    ' to a text box or a button's mnemonic: a key that closes the menu has been used.
+    Private m_menuClosed As Boolean
+    Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+        m_menuClosed = False
+        Return MyBase.ProcessCmdKey(msg, keyData) OrElse m_menuClosed
+    End Function
+    Private Sub MainMenu_Collapse(ByVal sender As Object, ByVal e As EventArgs) Handles MainMenu.Collapse
+        m_menuClosed = True
+    End Sub
+
     'Loads the requested editor form if it is not currently loaded,
     'and displays the current editor in the editor form
     '-------------------------------------------------------------
@@ -70,6 +87,9 @@ Partial Public Class ExplorerForm
                             End If
                             expNode.NodeForm.BringToFront()
                             expNode.NodeForm.Activate()
+                            ' Mono's BringToFront makes the page the active child without raising Activated,
+                            ' where each page reloads the problem's current values: raise it here.
+                            GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(expNode.NodeForm, New Object() {EventArgs.Empty})
 
                             Exit Sub
 

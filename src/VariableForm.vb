@@ -117,6 +117,7 @@ Partial Public Class VariableForm
         End Get
         Set(ByVal Value As String)
             DescrText.Text = Value
+            DescrText.Modified = False ' Mono keeps the flag when Text is set from code; .NET clears it
         End Set
     End Property
 

@@ -178,4 +178,37 @@ Public Class ControlsTests
                                    Assert.Contains("Shifts", ControlsNode(main).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
                                End Sub)
     End Sub
+
+    <Fact>
+    Public Sub ACategoryNodeMadeForANewElementListsItsControls()
+        OnUiThread("Bank.xml", Sub()
+                                   Dim main As ArenaExplorerForm = NewProblem()
+                                   main.AddArrayElementVariable(main.OptProblem.FindVariableByName("Staff[1..3]"), 2, 0)
+                                   Dim shifts As VariableListForm = Show(main, ControlsNode(main).Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Shifts"))
+                                   Assert.Equal({"Staff[1..3]", "Staff[2]"}, Rows(shifts).Select(Function(x) CStr(x(2))))
+                               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AListEditAfterADescriptionWasTypedLeavesTheOtherControlsDescriptions()
+        OnUiThread("Bank.xml", Sub()
+                                   Dim main As ArenaExplorerForm = NewProblem()
+                                   Dim list As VariableListForm = main.ActiveMdiChild
+                                   SelectRows(list, "MaxQueue")
+                                   Click(list, "ModifyBtn")
+                                   Dim editor As VariableForm = main.ActiveMdiChild
+                                   Dim descr As TextBox = GetMember(editor, "DescrText")
+                                   descr.Text = "Queue cap"
+                                   descr.Modified = True ' as typing leaves it
+                                   Click(editor, "BtnOK")
+                                   Show(main, ControlsNode(main))
+                                   SelectRows(list, "MaxQueue", "Teller")
+                                   Click(list, "ModifyBtn")
+                                   Type(editor, "NumericHighBound", "20")
+                                   Click(editor, "BtnOK")
+                                   Dim vars = {"MaxQueue", "Teller"}.Select(Function(n) main.OptProblem.FindVariableByName(n))
+                                   Assert.Equal({20.0, 20.0}, vars.Select(Function(v) v.UpperBound))
+                                   Assert.Equal({"Queue cap", ""}, vars.Select(Function(v) v.Description))
+                               End Sub)
+    End Sub
 End Class
