@@ -236,8 +236,10 @@ Partial Public Class ConstraintForm
     ''' before the end of the inserted text.
     ''' </summary>
     Private Sub InsertText(ByVal text As String, Optional ByVal back As Integer = 0)
+        Dim start As Integer = ExprTxt.SelectionStart
         ExprTxt.SelectedText = text
-        ExprTxt.SelectionStart -= back
+        ' Mono can leave the caret elsewhere than after the text when it wraps to a new line.
+        ExprTxt.SelectionStart = start + text.Length - back
         ExprTxt.Focus()
     End Sub
 
@@ -268,7 +270,7 @@ Partial Public Class ConstraintForm
 
     Private Sub TreeView1_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles TreeView1.MouseDown
         Dim node As TreeNode = TreeView1.GetNodeAt(e.X, e.Y)
-        If e.Button = MouseButtons.Left AndAlso node IsNot Nothing AndAlso node.Tag IsNot Nothing Then InsertText(CStr(node.Tag))
+        If e.Button = MouseButtons.Left AndAlso e.Clicks = 1 AndAlso node IsNot Nothing AndAlso node.Tag IsNot Nothing Then InsertText(CStr(node.Tag))
     End Sub
 
 End Class

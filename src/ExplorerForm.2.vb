@@ -216,6 +216,7 @@ Partial Public Class ExplorerForm
             ' This empties the list from the front until Count is zero, so no stale node or form
             ' survives a reload.
             Do While m_Explorer.Count() > 0
+                If Not (m_Explorer(0).NodeForm Is Nothing) Then m_Explorer(0).NodeForm.Close()
                 m_Explorer.RemoveAt(0)
             Loop
 
@@ -290,6 +291,9 @@ Partial Public Class ExplorerForm
     Protected Sub InitEditors()
         Try
             ' Instantiate the editor dialogs
+            For Each oldEditor As Form In New Form() {m_VariableEditor, m_ConstraintEditor, m_ObjectiveEditor, m_SolutionEditor}
+                If Not (oldEditor Is Nothing) Then oldEditor.Close()
+            Next
             m_VariableEditor = CreateVariableForm()
             m_ConstraintEditor = CreateConstraintForm
             m_ObjectiveEditor = CreateObjectiveForm()
@@ -327,6 +331,9 @@ Partial Public Class ExplorerForm
         End If
 
         Try
+            ' Mono's toolbar takes the focus when clicked (the Windows one does not), so the page had
+            ' no active control left for the Cut, Copy and Paste buttons.
+            GetType(Control).GetMethod("SetStyle", System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.NonPublic).Invoke(ToolBarMain, New Object() {ControlStyles.Selectable, False})
         Catch ex As Exception
             Call ShowException(ex)
         End Try

@@ -958,7 +958,13 @@ Partial Public Class ExplorerForm
                 vb6FileReader = New VB6File
                 UpdateStatus(rm.GetString("STR_READINGVB6"))
                 Application.DoEvents()
-                vb6FileReader.ReadVB6File(filePath, m_ProblemDefn)
+                Try
+                    vb6FileReader.ReadVB6File(filePath, m_ProblemDefn)
+                Catch vbe As System.Exception
+                    MessageBox.Show(rm.GetString("STR_FILEREADERR") & vbNewLine & vbe.Message, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    'Stop loading file
+                    m_ProblemDefn.LoadFailed = True
+                End Try
             End If
 
             'Check to make sure there is nothing wrong with the model

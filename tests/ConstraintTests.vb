@@ -56,6 +56,19 @@ Public Class ConstraintTests
     End Sub
 
     <Fact>
+    Public Sub ADoubleClickOnATreeItemInsertsItsNameOnce()
+        OnUiThread("Bank.xml", Sub()
+                                   Dim f As ArenaConstraintForm = Editor(Of ArenaConstraintForm)(NewProblem(True), "MenuAddConstraint")
+                                   Dim tv As TreeView = GetMember(f, "TreeView1")
+                                   Dim item As TreeNode = tv.Nodes(0).Nodes(0)
+                                   For clicks As Integer = 1 To 2
+                                       CallMember(tv, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, clicks, item.Bounds.X + 2, item.Bounds.Y + 2, 0))
+                                   Next
+                                   Assert.Equal(CStr(item.Tag), f.Expression)
+                               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ObjectivesAreAddedWithTheirGoalOneIsSelectedActiveAndOneDeleted()
         OnUiThread("Bank.xml", Sub()
                                    Dim main As ArenaExplorerForm = NewProblem(True)

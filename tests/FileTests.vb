@@ -81,6 +81,18 @@ Public Class FileTests
     End Sub
 
     <Fact>
+    Public Sub OpeningATextFileSaysItCouldNotBeReadAndBringsBackTheStartUpPage()
+        OnUiThread("Bank.xml", Sub()
+                                   Dim main As ArenaExplorerForm = NewProblem()
+                                   Dim file As String = Path.Combine(TempFolder(), "notes.txt")
+                                   IO.File.WriteAllText(file, "just some notes" & vbLf)
+                                   CallMember(main, "LoadOptFile", file)
+                                   Assert.Contains(Messages, Function(m) m.StartsWith(Strings("ArenaExplorerFormStrings", "STR_FILEREADERR")))
+                                   Assert.NotNull(GetMember(main, "m_StartUpForm"))
+                               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub AFirstStartWithNoConfigFileShowsTheStartUpPage()
         OnUiThread("Bank.xml", Sub()
                                    Assert.False(IO.File.Exists(ConfigSettings.ConfigFilePath))

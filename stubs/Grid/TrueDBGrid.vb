@@ -473,6 +473,14 @@ Namespace C1.Win.C1TrueDBGrid
             View.Invalidate()
         End Sub
 
+        ''' <summary>Mono's DataGridView shows each scroll bar also because the other one shows, so where
+        ''' neither is needed on its own it turned them on and off without end, each change painting
+        ''' again (a hang): there it gets none.</summary>
+        Private Sub View_Paint(sender As Object, e As PaintEventArgs) Handles View.Paint
+            Dim bars As ScrollBars = If(NeedsScrollBar(True) OrElse NeedsScrollBar(False), ScrollBars.Both, ScrollBars.None)
+            If View.ScrollBars <> bars Then View.ScrollBars = bars
+        End Sub
+
         Private Sub View_MouseDown(sender As Object, e As MouseEventArgs) Handles View.MouseDown
             m_mouseDown = True
         End Sub
