@@ -52,7 +52,7 @@ Public Class ConstraintTests
     <Fact>
     Public Sub ADoubleClickOnATreeItemInsertsItsNameOnce()
         OnUiThread("Bank.xml", Sub()
-                                   Dim f As ArenaConstraintForm = Editor(Of ArenaConstraintForm)(NewProblem(True), "MenuAddConstraint")
+                                   Dim f As ArenaConstraintForm = Click(NewProblem(True), "MenuAddConstraint")
                                    Dim tv As TreeView = GetMember(f, "TreeView1")
                                    Dim item As TreeNode = tv.Nodes(0).Nodes(0)
                                    For clicks As Integer = 1 To 2

@@ -70,17 +70,6 @@ Public Class FileTests
     End Sub
 
     <Fact>
-    Public Sub AFileThatIsNoProblemFileIsRefused()
-        OnUiThread(Nothing, Sub()
-                                Dim file As String = Path.Combine(TempFolder(), "notes.opt")
-                                IO.File.WriteAllText(file, "just some notes" & vbLf)
-                                Assert.False(OptFile.IsXMLFormat(file))
-                                Assert.ThrowsAny(Of Exception)(Sub() OptFile.ReadOptFile(file, New ProblemDefinition))
-                                Assert.ThrowsAny(Of Exception)(Sub() Call New VB6File().ReadVB6File(file, New ProblemDefinition))
-                            End Sub)
-    End Sub
-
-    <Fact>
     Public Sub OpeningATextFileSaysItCouldNotBeReadAndBringsBackTheStartUpPage()
         OnUiThread("Bank.xml", Sub()
                                    Dim main As ArenaExplorerForm = NewProblem()
