@@ -86,7 +86,6 @@ Partial Public Class ExplorerForm
                                 expNode.NodeForm.Enabled = Not OptInProgress
                             End If
                             expNode.NodeForm.BringToFront()
-                            expNode.NodeForm.Activate()
                             ' Mono's BringToFront makes the page the active child without raising Activated,
                             ' where each page reloads the problem's current values: raise it here.
                             GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(expNode.NodeForm, New Object() {EventArgs.Empty})
