@@ -159,6 +159,8 @@ Public Class SuggestedSolutionsForm
 
     Public Sub AddSolutionToList(ByVal sol As SuggestedSolution)
         Try
+            ' A table built for other included controls is rebuilt first, as Activated does.
+            If VarKey() <> m_VarKey Then CreateSolutionDataTable()
             AddRow(sol)
             Grid.ColumnAutoSize(SolutionListGrid)
             ResizeGrid()

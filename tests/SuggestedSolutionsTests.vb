@@ -7,7 +7,12 @@ Public Class SuggestedSolutionsTests
     ''' <summary>A new problem with the controls given included through the Controls list, whose boxes are copied to the controls on leaving it.</summary>
     Private Shared Function NewProblemWith(ByVal ParamArray controls() As String) As ArenaExplorerForm
         Dim main As ArenaExplorerForm = NewProblem()
-        Dim vars As Form = main.ActiveMdiChild
+        Include(main, controls)
+        Return main
+    End Function
+
+    Private Shared Sub Include(ByVal main As ArenaExplorerForm, ByVal ParamArray controls() As String)
+        Dim vars As Form = Show(main, 0)
         Dim grid As Object = GetMember(vars, "VarListGrid")
         For i As Integer = 0 To CType(GetMember(vars, "m_GridData"), DataTable).Rows.Count - 1
             If controls.Contains(CType(grid.Columns(GetMember(vars, "TagColumn")).CellValue(i), DecisionVariable).Name) Then
@@ -15,8 +20,7 @@ Public Class SuggestedSolutionsTests
                 CallMember(grid, "EditCell", GetMember(vars, "IncludeColumn"), True)
             End If
         Next
-        Return main
-    End Function
+    End Sub
 
     ''' <summary>The editor's value boxes by control name.</summary>
     Private Shared Function Boxes(ByVal editor As SolutionEditorForm) As Dictionary(Of String, TextBox)
@@ -129,6 +133,25 @@ Public Class SuggestedSolutionsTests
                                    Show(main, 5)
                                    Assert.True(chk.Enabled)
                                    Assert.Contains("(1)", chk.Text)
+                               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ABestSolutionAddedToAListBuiltBeforeTheControlsWereIncludedGetsTheirColumns()
+        OnUiThread("Bank.xml", Sub()
+                                   Dim main As ArenaExplorerForm = NewProblem()
+                                   Dim list As SuggestedSolutionsForm = Show(main, 4)
+                                   Include(main, "Teller")
+                                   Dim p As ProblemDefinition = main.OptProblem
+                                   p.FindOutputVariableByName("Total Cost").Included = True
+                                   Dim ob As Objective = p.AddObjective()
+                                   ob.Expression = "[Total Cost]" : ob.Active = True
+                                   p.ValidateObjective(ob)
+                                   p.Options.NumIterations = 3
+                                   Click(main, "MenuStartOpt")
+                                   Click(main.ActiveMdiChild, "BtnAddSuggested")
+                                   Dim teller As DecisionVariable = p.FindVariableByName("Teller")
+                                   Assert.Equal(p.SuggestedSolutions(0).GetValue(teller.VarID), Rows(list).Single()("Teller"))
                                End Sub)
     End Sub
 

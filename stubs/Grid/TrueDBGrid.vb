@@ -635,6 +635,9 @@ Namespace C1.Win.C1TrueDBGrid
             End Get
             Set(value As Boolean)
                 m_view.Columns(m_index).Visible = value
+                ' Mono's DataGridView counts a hidden column's width when it judges whether a cell is in
+                ' view, so a grid whose columns fit scrolled sideways to a clicked cell: it gets the least.
+                If Not value Then m_view.Columns(m_index).MinimumWidth = 2 : m_view.Columns(m_index).Width = 2
             End Set
         End Property
 
@@ -659,7 +662,7 @@ Namespace C1.Win.C1TrueDBGrid
         End Property
 
         Public Sub AutoSize()
-            m_view.AutoResizeColumn(m_index, DataGridViewAutoSizeColumnMode.AllCells)
+            If Visible Then m_view.AutoResizeColumn(m_index, DataGridViewAutoSizeColumnMode.AllCells)
         End Sub
     End Class
 
