@@ -185,6 +185,7 @@ Public Class SuggestedSolutionsForm
     ''' A solution that is not in the grid is ignored.
     ''' </summary>
     Public Sub UpdateSolutionInList(ByVal sol As SuggestedSolution)
+        If VarKey() <> m_VarKey Then CreateSolutionDataTable()
         Dim row As DataRow = FindSolutionInGrid(sol)
         If Not row Is Nothing Then
             FillRow(row, sol)

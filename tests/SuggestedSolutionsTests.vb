@@ -117,6 +117,9 @@ Public Class SuggestedSolutionsTests
                                    Click(editor, "BtnOK")
                                    Assert.Equal(1.0, sol.GetValue(teller))
                                    Assert.Equal(1.0, Rows(list).Single()("Teller"))
+                                   ' Undone after another control is included, with the list not shown.
+                                   Include(main, "MaxQueue")
+                                   Show(main, 5)
                                    Click(main, "UndoItem1")
                                    Assert.Equal(2.0, sol.GetValue(teller))
                                    Assert.Equal(2.0, Rows(list).Single()("Teller"))
