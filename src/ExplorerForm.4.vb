@@ -738,19 +738,11 @@ Partial Public Class ExplorerForm
                 Else
                     EnableMenusAndToolbar(ExplorerState.EXP_INITIALIZING)
                     m_ProblemDefn.ClearModifiedStatus()
-                    m_LoadFileForm.Close()
-                    m_LoadFileForm = Nothing
-                    m_StartUpForm = New StartUpForm(Me)
-                    m_StartUpForm.DemoVersion = m_simIF.DemoVersion
-                    m_StartUpForm.Show()
+                    ShowStartUpAfterFailedLoad()
                 End If
             Else
                 EnableMenusAndToolbar(ExplorerState.EXP_INITIALIZING)
-                m_LoadFileForm.Close()
-                m_LoadFileForm = Nothing
-                m_StartUpForm = New StartUpForm(Me)
-                m_StartUpForm.DemoVersion = m_simIF.DemoVersion
-                m_StartUpForm.Show()
+                ShowStartUpAfterFailedLoad()
             End If
 
         Catch ex As System.Exception
@@ -874,11 +866,7 @@ Partial Public Class ExplorerForm
             Else
 
                 EnableMenusAndToolbar(ExplorerState.EXP_INITIALIZING)
-                m_LoadFileForm.Close()
-                m_LoadFileForm = Nothing
-                m_StartUpForm = New StartUpForm(Me)
-                m_StartUpForm.DemoVersion = m_simIF.DemoVersion
-                m_StartUpForm.Show()
+                ShowStartUpAfterFailedLoad()
             End If
 
         Catch ex As System.Exception
@@ -889,6 +877,16 @@ Partial Public Class ExplorerForm
 
         End Try
 
+    End Sub
+
+    'Closes the loading page and gives the start-up page back.
+    '---------------------------------------------------------
+    Private Sub ShowStartUpAfterFailedLoad()
+        m_LoadFileForm.Close()
+        m_LoadFileForm = Nothing
+        m_StartUpForm = New StartUpForm(Me)
+        m_StartUpForm.DemoVersion = m_simIF.DemoVersion
+        m_StartUpForm.Show()
     End Sub
 
     'Prompts for a file name to save the template to.
