@@ -144,13 +144,15 @@ Public Class AdvancedOptimizationForm
                 Me.Enabled = False
                 CType(MdiParent, ExplorerForm).RunMoreReplications(CInt(NumMaxReps.Text), CInt(NumRepSolutions.Text))
             ElseIf RadioRankSelect.Checked Then
-                Dim iz As Double = CDbl(IZone.Text)
+                ' No group separator is taken, so a period typed where the decimal mark is a comma
+                ' is refused rather than read as a thousands mark.
+                Dim iz As Double = Double.Parse(IZone.Text, Globalization.NumberStyles.Float)
                 Dim str As String
                 Dim Prb As Double
                 ' Keeps the text before "%", e.g. "99.9%" gives 99.9 and then 0.999. Every
-                ' ComboProb item must contain "%".
+                ' ComboProb item must contain "%", and the items are written with a period.
                 str = ComboProb.Text.Substring(0, ComboProb.Text.IndexOf("%"))
-                Prb = CDbl(str) / 100
+                Prb = Double.Parse(str, Globalization.CultureInfo.InvariantCulture) / 100
                 Me.Enabled = False
                 CType(MdiParent, ExplorerForm).RunRankAndSelect(iz, Prb, CInt(NumRSReps.Text), CInt(NumRSSolCount.Text))
             End If

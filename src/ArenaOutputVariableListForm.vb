@@ -336,6 +336,7 @@ Public Class ArenaOutputVariableListForm
             End If
 
             selectForm.Close()
+            selectForm.Dispose()
         Catch ex As Exception
             OptQuestEx.ShowException(ex)
         End Try

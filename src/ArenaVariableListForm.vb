@@ -380,8 +380,9 @@ Partial Public Class ArenaVariableListForm
                 Dim mainFrm As ArenaExplorerForm = CType(Me.MdiParent, ArenaExplorerForm)
                 mainFrm.AddArrayElementVariable(var, form.Dimension1, form.Dimension2)
             End If
-            ' The dialog is closed whatever the user chose.
+            ' The dialog is closed and released whatever the user chose.
             form.Close()
+            form.Dispose()
         Catch ex As Exception
             OptQuestEx.ShowException(ex)
         End Try

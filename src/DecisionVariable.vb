@@ -185,10 +185,10 @@ Public Class DecisionVariable
 				Case DecisionVariable.VariableType.VARCONTINUOUS
 					IsInteger = False
 				Case DecisionVariable.VariableType.VARDISCRETE
-					' IEEERemainder rounds to the nearest integer, so 2.3 gives 0.3 but 2.7 gives
-					' -0.3. Only a positive remainder returns False here.
-					If (Math.IEEERemainder(m_LowerBound, 1)) > 0 Then Return False
-					If (Math.IEEERemainder(m_StepSize, 1)) > 0 Then Return False
+					' IEEERemainder rounds to the nearest integer, so 2.3 gives 0.3 and 2.7 gives
+					' -0.3; any remainder but 0 returns False here.
+					If (Math.IEEERemainder(m_LowerBound, 1)) <> 0 Then Return False
+					If (Math.IEEERemainder(m_StepSize, 1)) <> 0 Then Return False
 					Return True
 				Case DecisionVariable.VariableType.VARDESIGN
 					Return True
@@ -528,34 +528,33 @@ Public Class DecisionVariableCollection
 	End Function
 
 	''' <summary>
-	''' Only objects whose runtime type is exactly DecisionVariable pass. A subclass instance throws
-	''' despite the message.
+	''' Only a DecisionVariable or an instance of a subclass passes.
 	''' </summary>
 	Protected Overrides Sub OnInsert(ByVal index As Integer, ByVal value As Object)
-		If Not value.GetType().Equals(GetType(DecisionVariable)) Then
+		If Not TypeOf value Is DecisionVariable Then
 			Throw New ArgumentException("value must derive from type DecisionVariable.", "value")
 		End If
 
 	End Sub
 
 	Protected Overrides Sub OnRemove(ByVal index As Integer, ByVal value As Object)
-		If Not value.GetType().Equals(GetType(DecisionVariable)) Then
+		If Not TypeOf value Is DecisionVariable Then
 			Throw New ArgumentException("value must derive from type DecisionVariable.", "value")
 		End If
 	End Sub
 
 	Protected Overrides Sub OnSet(ByVal index As Integer, ByVal oldValue As Object, ByVal newValue As Object)
-		If Not newValue.GetType().Equals(GetType(DecisionVariable)) Then
+		If Not TypeOf newValue Is DecisionVariable Then
 			Throw New ArgumentException("newValue must derive from type DecisionVariable.", "newValue")
 		End If
 	End Sub
 
 	''' <summary>
-	''' CollectionBase calls this before OnInsert, OnSet and OnRemove. A Nothing value fails at
-	''' GetType, so the list never holds Nothing.
+	''' CollectionBase calls this before OnInsert, OnSet and OnRemove. A Nothing value fails the
+	''' type test, so the list never holds Nothing.
 	''' </summary>
 	Protected Overrides Sub OnValidate(ByVal value As Object)
-		If Not value.GetType().Equals(GetType(DecisionVariable)) Then
+		If Not TypeOf value Is DecisionVariable Then
 			Throw New ArgumentException("value must derive from type DecisionVariable.", "value")
 		End If
 	End Sub

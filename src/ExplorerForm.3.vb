@@ -504,8 +504,11 @@ Partial Public Class ExplorerForm
                         If ((ndx <> idx) AndAlso String.Compare(oldNode.Text, parentNode.Nodes.Item(ndx).Text) < 0) Then
                             If idx < ndx Then
                                 ' New node should be located before the updated node, but it's
-                                ' following it. Everything in between will shift up. Just clean up.
-                                Exit Sub
+                                ' following it. Everything in between will shift up, so the
+                                ' node goes one place earlier, where it already is when nothing
+                                ' lies in between.
+                                ndx -= 1
+                                If idx = ndx Then Exit Sub
                             End If
                             ' The flag stays True only while the node is detached and reattached;
                             ' the Finally block clears it again if Remove or Insert throws.
@@ -694,8 +697,7 @@ Partial Public Class ExplorerForm
         If result = Windows.Forms.DialogResult.Cancel Then Return result
 
         Dim decnVar As DecisionVariable
-        ' With closeForm False the function ends without Return, so the caller gets
-        ' DialogResult.None.
+        ' With closeForm False the tree and list views are left as they are.
         If closeForm Then
             If m_currentEditorObject Is Nothing = False Then
 
@@ -711,8 +713,8 @@ Partial Public Class ExplorerForm
                     UpdateObjectInListView(m_currentEditorObject)
                 End If
             End If
-            Return result
         End If
+        Return result
     End Function
 
     Public Sub SaveIncludeChanges()

@@ -130,6 +130,7 @@ Partial Public Class ExplorerForm
                 Else
                     'Do not edit
                     m_currentEditor = Nothing
+                    Exit Sub
                 End If
 
             ElseIf (TypeOf m_currentEditorObject Is OutputVariable) Then
@@ -651,10 +652,6 @@ Partial Public Class ExplorerForm
                 Exit Sub
             End If
 
-            'Clear out the previous optimization
-            '-------------------
-            m_opt = Nothing
-
             'Allow the user to save any active changes
             '-----------------------------------------
             Dim result As DialogResult
@@ -662,6 +659,11 @@ Partial Public Class ExplorerForm
             If result = DialogResult.Cancel Then
                 Exit Sub
             End If
+
+            'Clear out the previous optimization
+            '-------------------
+            If Not (m_opt Is Nothing) Then m_opt.CloseLogFile()
+            m_opt = Nothing
 
             'Ask to save any changes to the current problem
             '-------------------------------------------
@@ -808,6 +810,7 @@ Partial Public Class ExplorerForm
 
             'Clear out the previous optimization
             '-------------------
+            If Not (m_opt Is Nothing) Then m_opt.CloseLogFile()
             m_opt = Nothing
 
             'Close the start form
@@ -1020,6 +1023,7 @@ Partial Public Class ExplorerForm
 
         Catch ex As System.Exception
             ShowException(ex)
+            m_ProblemDefn.LoadFailed = True
             Exit Sub
 
         Finally

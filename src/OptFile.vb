@@ -34,9 +34,9 @@ Public Class OptFile
         AddHandler serializer.UnknownAttribute, AddressOf serializer_UnknownAttribute
 
         Try
-            Dim readfile As New FileStream(filePath, FileMode.Open)
-            problem = DirectCast(serializer.Deserialize(readfile), ProblemDefinition)
-            readfile.Close()
+            Using readfile As New FileStream(filePath, FileMode.Open)
+                problem = DirectCast(serializer.Deserialize(readfile), ProblemDefinition)
+            End Using
         Catch e As Exception
             OptQuestEx.ShowException(e)
             Throw e
@@ -85,6 +85,7 @@ Public Class OptFile
             serializer.Serialize(DirectCast(file, TextWriter), problem)
             file.Close()
         Catch e As Exception
+            file.Close()
             OptQuestEx.ShowException(e)
             Throw e
         End Try
@@ -99,6 +100,7 @@ Public Class OptFile
             serializer.Serialize(DirectCast(file, TextWriter), config)
             file.Close()
         Catch e As Exception
+            file.Close()
             ' Errors are shown but not rethrown, so callers cannot tell whether saving
             ' succeeded.
             OptQuestEx.ShowException(e)
@@ -108,14 +110,14 @@ Public Class OptFile
     Public Shared Function IsXMLFormat(ByVal filePath As String) As Boolean
         Dim retVal As Boolean = False
         Try
-            Dim file As New StreamReader(filePath)
-            Dim line As String = file.ReadLine
-            ' Only the first line is checked for an XML declaration. An empty file makes
-            ' ReadLine return Nothing, so the error is shown and False is returned.
-            If line.IndexOf("xml version") >= 0 Then
-                retVal = True
-            End If
-            file.Close()
+            Using file As New StreamReader(filePath)
+                Dim line As String = file.ReadLine
+                ' Only the first line is checked for an XML declaration. An empty file makes
+                ' ReadLine return Nothing, so the error is shown and False is returned.
+                If line.IndexOf("xml version") >= 0 Then
+                    retVal = True
+                End If
+            End Using
             Return retVal
         Catch e As Exception
             OptQuestEx.ShowException(e)

@@ -332,6 +332,7 @@ Public Class Optimization
                 _logWriter.Flush()
                 LogSolutions(GetCSVPath(_problem.Options.SolutionLogFilePath))
             Catch e As Exception
+                If (Not _logWriter Is Nothing) Then _logWriter.Close()
                 _logWriter = Nothing
             End Try
 
@@ -356,7 +357,7 @@ Public Class Optimization
         If ext.Length = 0 Then
             rtnString = fullPath & ".csv"
         Else
-            rtnString = fullPath.Replace(ext, ".csv")
+            rtnString = fullPath.Substring(0, fullPath.Length - ext.Length) & ".csv"
         End If
         Return rtnString
 

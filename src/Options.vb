@@ -218,11 +218,11 @@ Public Class Options
     Private _ConfidenceLevelPct As ConfidenceLevelType = ConfidenceLevelType.PCT95
     Public Property ConfidenceLevelPercent() As ConfidenceLevelType
         Get
-            Return (ConfidenceLevelType.PCT95)
+            Return (_ConfidenceLevelPct)
         End Get
         Set(ByVal newConfidenceLevelPct As ConfidenceLevelType)
             If (_ConfidenceLevelPct <> newConfidenceLevelPct) Then
-                _ConfidenceLevelPct = (ConfidenceLevelType.PCT95)
+                _ConfidenceLevelPct = (newConfidenceLevelPct)
                 _Modified = True
             End If
         End Set

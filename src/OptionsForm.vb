@@ -252,7 +252,6 @@ Partial Public Class OptionsForm
             CType(MdiParent, ExplorerForm).RunOptimization()
         Catch exp As Exception
             OptQuestEx.ShowException(exp)
-            Throw exp
         Finally
             EnableControls(True)
         End Try

@@ -446,7 +446,7 @@ Imports QualaVan.OptQuestNET
             For i = 0 To OutputVars.Count - 1
                 Dim sb As OutputVariable
                 sb = OutputVars.Item(i)
-                If (name >= sb.Name) Then
+                If (name < sb.Name) Then
                     OutputVars.Insert(i, ov)
                     Exit For
                 End If
@@ -1124,8 +1124,8 @@ Imports QualaVan.OptQuestNET
             ' Validation changes the stored option here, so the call is not read-only.
             Options.RunSuggestedSolutions = False
             If (Not Options.AutoStop) AndAlso (Not Options.ManualStop) AndAlso (Not Options.IterationCountStop) Then
-                ' Return the valid options since we have cleared the run suggested solutions option
-                Return Not Options.Valid
+                ' With the run suggested solutions option cleared no stop option is left
+                Return False
             End If
         End If
         ' Return the valid options

@@ -307,6 +307,7 @@ Public Class SimulationIF
         Catch ex As Exception
 
             OptQuestEx.ShowException(ex)
+            _problem.LoadFailed = True
 
         End Try
 
@@ -746,6 +747,7 @@ Public Class SimulationIF
                 CType(_oModel, Arena.Model).BatchMode = _DefaultBatchMode
                 CType(_oModel, Arena.Model).PauseBetweenReplications = _DefaultPause
                 CType(_oModel, Arena.Model).RunInFullScreenMode = _DefaultRunInFullScreen
+                CType(_oModel, Arena.IModel).SIMAN.RunMaximumReplications = _DefaultRunMaximumReplications
                 CType(_oModel, Arena.Model).PreviousReplications = 0
 
             End If

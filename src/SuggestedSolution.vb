@@ -355,10 +355,11 @@ Public Class SuggestedSolution
                         ' The offset from the lower bound must be a whole number of steps; for
                         ' example, lower bound 2 and step 0.5 give 3.5 - 2 = 1.5, and 1.5 Mod 0.5
                         ' = 0, which passes, while 3.7 leaves 0.2 and fails. The remainder is
-                        ' compared through OQDouble rather than with =.
+                        ' compared through OQDouble rather than with =, and a remainder just under
+                        ' one step (0.3 Mod 0.1 gives 0.0999...) counts as 0.
                         discreteTest = New OQDouble((curSuggestedValue.Value - curDecVar.LowerBound) Mod curDecVar.DiscreteStepSize)
 
-                        If Not discreteTest.EQ(0) Then
+                        If Not discreteTest.EQ(0) AndAlso Not discreteTest.EQ(curDecVar.DiscreteStepSize) Then
                             Me.Valid = False
                             Return False
                         End If

@@ -40,25 +40,25 @@ Public Class VB6File
     ' Main entry point to process the file
     Public Sub ReadVB6File(ByVal filePath As String, ByVal problem As ProblemDefinition)
         Try
-            Dim sr As New StreamReader(filePath)
-            Dim strFirstLine As String = sr.ReadLine
-            ' Only the first line is checked, and any line that contains PRODUCTNAME anywhere is
-            ' accepted.
-            If (strFirstLine.IndexOf(PRODUCTNAME) < 0) Then
-                Dim ex As New System.Exception("This does not appear to be a valid Arena optimization file")
-                Throw ex
-            End If
+            Using sr As New StreamReader(filePath)
+                Dim strFirstLine As String = sr.ReadLine
+                ' Only the first line is checked, and any line that contains PRODUCTNAME anywhere is
+                ' accepted.
+                If (strFirstLine.IndexOf(PRODUCTNAME) < 0) Then
+                    Dim ex As New System.Exception("This does not appear to be a valid Arena optimization file")
+                    Throw ex
+                End If
 
-            ' This is set before any section is read, so it stays True even if a later section
-            ' fails.
-            problem.VB6OptFile = True
-            ' The order of these calls must match the order of sections in the file, because every
-            ' reader advances the same stream.
-            ReadVariables(sr, problem)
-            ReadConstraints(sr, problem)
-            ReadObjectiveAndRequirements(sr, problem)
-            ReadOptions(sr, problem)
-            sr.Close()
+                ' This is set before any section is read, so it stays True even if a later section
+                ' fails.
+                problem.VB6OptFile = True
+                ' The order of these calls must match the order of sections in the file, because every
+                ' reader advances the same stream.
+                ReadVariables(sr, problem)
+                ReadConstraints(sr, problem)
+                ReadObjectiveAndRequirements(sr, problem)
+                ReadOptions(sr, problem)
+            End Using
         Catch ex As Exception
             ' Each section reader catches and shows its own errors, so this handler mainly sees a
             ' failure to open the file or a rejected header. Those are shown here and also
@@ -364,9 +364,9 @@ Public Class VB6File
             objective.Maximize = bMaximize
 
             strLine = sr.ReadLine()
-            index2 = strLine.IndexOf(",")
-            ' startPoint is still 0 here, so the name is all text before the first comma on the
-            ' line.
+            ' As in CreateRequirement, the comma that ends the name is searched for after "]", so
+            ' a comma inside "[1,2]" is not taken as the separator. startPoint is still 0 here.
+            index2 = strLine.IndexOf(",", Math.Max(strLine.IndexOf("]"), 0))
             strValue = strLine.Substring(startPoint, index2)
             outputVar = problem.AddOutputVariable
             outputVar.Name = strValue.Trim()
@@ -504,19 +504,19 @@ Public Class VB6File
                 llower = Convert.ToDouble(strLower)
                 lupper = Convert.ToDouble(strUpper)
                 ' For example, lower 10, upper 20 and 3 steps give move = 5. Stepping the upper
-                ' bound gives "(20, 15, 10) <= [name]", and stepping the lower bound gives "(10,
+                ' bound gives "[name] <= (20, 15, 10)", and stepping the lower bound gives "(10,
                 ' 15, 20) <= [name]". With fewer than 2 steps the loop does not run, and the list
                 ' holds only the starting bound.
                 move = (lupper - llower) / (numSteps - 1)
                 If (upperMove) Then
                     'Do a Bunch of constraints
                     move2 = lupper
-                    c.Expression = "(" & move2.ToString
+                    c.Expression = "[" & requirement.Name & "] <= (" & move2.ToString
                     For iIndex = 0 To numSteps - 2
                         move2 = move2 - move
                         c.Expression &= ", " & move2.ToString
                     Next
-                    c.Expression &= ") <= [" & requirement.Name & "]"
+                    c.Expression &= ")"
                 Else
                     'Do a Bunch of constraints
                     move2 = llower

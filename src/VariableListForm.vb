@@ -665,8 +665,11 @@ Public Class VariableListForm
                 ' Get the variable from the grid
                 tempVar = CType(m_GridData.Rows(Idx).Item(TagColumn), DecisionVariable)
 
-                ' Clear the selection
-                m_GridData.Rows(Idx).Item(IncludeColumn) = False
+                ' Only clear the variable if its selection can be changed
+                If tempVar.AllowInclude Then
+                    ' Clear the selection
+                    m_GridData.Rows(Idx).Item(IncludeColumn) = False
+                End If
 
             Next Idx
 

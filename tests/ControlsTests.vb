@@ -80,15 +80,15 @@ Public Class ControlsTests
                                    Assert.Equal("MaxQueue", editor.VarName)
                                    Click(editor, "DiscreteRadio")
                                    Type(editor, "NumericLowBound", "8")
-                                   Type(editor, "NumericSugg", "9")
+                                   Type(editor, "NumericSugg", "9.5")
                                    Type(editor, "NumericHighBound", "12")
-                                   Type(editor, "NumericStep", "0.5")
+                                   Type(editor, "NumericStep", "0.75")
                                    Click(editor, "BtnOK")
                                    Dim v As DecisionVariable = main.OptProblem.FindVariableByName("MaxQueue")
-                                   Assert.Equal(New Object() {DecisionVariable.VariableType.VARDISCRETE, 8.0, 9.0, 12.0, 0.5, True, True},
+                                   Assert.Equal(New Object() {DecisionVariable.VariableType.VARDISCRETE, 8.0, 9.5, 12.0, 0.75, True, True},
                                                 {v.Type, v.LowerBound, v.SuggestedValue, v.UpperBound, v.DiscreteStepSize, v.Included, v.Valid})
                                    Dim row As DataRow = Listed(main.ActiveMdiChild).Single()
-                                   Assert.Equal(New Object() {True, "Discrete", 8.0, 9.0, 12.0}, {row(0), row(4), row(5), row(6), row(7)})
+                                   Assert.Equal(New Object() {True, "Discrete", 8.0, 9.5, 12.0, "0.750000"}, {row(0), row(4), row(5), row(6), row(7), row(8)})
                                End Sub)
     End Sub
 

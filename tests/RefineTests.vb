@@ -69,9 +69,18 @@ Public Class RefineTests
                                    Next
                                    count.Value = 5
                                    Box(adv, "NumRSReps").Value = 12
+                                   ' Where the decimal mark is a comma, a typed period is refused and the listed "99.9%" still reads as 99.9.
+                                   Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+                                   Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
                                    CType(GetMember(adv, "IZone"), Control).Text = "0.5"
-                                   CType(GetMember(adv, "ComboProb"), ComboBox).SelectedIndex = 4
+                                   CType(GetMember(adv, "ComboProb"), ComboBox).SelectedIndex = 5
                                    CType(GetMember(adv, "BtnRunAdv"), Button).PerformClick()
+                                   Assert.IsNotType(Of RankAndSelectForm)(NodeForm(main, "m_SolutionsNodeIndex"))
+                                   CType(GetMember(adv, "IZone"), Control).Text = "0,5"
+                                   CType(GetMember(adv, "BtnRunAdv"), Button).PerformClick()
+                                   Threading.Thread.CurrentThread.CurrentCulture = culture
+                                   Dim engine As Object = GetMember(main, "m_opt")
+                                   Assert.Equal({0.5, 99.9 / 100}, {GetMember(engine, "m_rsZone"), GetMember(engine, "m_rsProb")})
 
                                    Dim rs As Form = NodeForm(main, "m_SolutionsNodeIndex")
                                    Assert.IsType(Of RankAndSelectForm)(rs)

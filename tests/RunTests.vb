@@ -11,7 +11,9 @@ Public Class RunTests
     <Fact>
     Public Sub Options_AreSetInTheFormAndKeptInTheSavedFile()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = OpenProblem(BankProblem(50))
+                                   Dim p As ProblemDefinition = BankProblem(50)
+                                   p.Options.ConfidenceLevelPercent = Options.ConfidenceLevelType.PCT90
+                                   Dim main As ArenaExplorerForm = OpenProblem(p)
                                    Dim f As Form = Show(main, "m_OptionsNodeIndex")
                                    GetMember(f, "ChkNumIterations").Checked = False
                                    GetMember(f, "ChkSuggestedSols").Checked = True
@@ -35,7 +37,7 @@ Public Class RunTests
                                        Assert.Equal({40, 4, 9}, {.NumIterations, .NumMinimumReplications, .NumMaximumReplications})
                                        Assert.True(.IterationCountStop AndAlso .AutoStop AndAlso .Valid)
                                        Assert.Equal(Options.ErrorControlType.VARYREPLICATIONS, .ErrorControl)
-                                       Assert.Equal(Options.ConfidenceLevelType.PCT95, .ConfidenceLevelPercent)
+                                       Assert.Equal(Options.ConfidenceLevelType.PCT90, .ConfidenceLevelPercent)
                                        Assert.Equal(0.05, .ConfidenctErrorPct, 6)
                                        Assert.Equal(log, .SolutionLogFilePath)
                                    End With
@@ -133,6 +135,11 @@ Public Class RunTests
 
                                    GetMember(f, "TextSolutionsFile").Text = ""
                                    refused("LblLogFile", "STR_DIRERROR")
+                                   ' Running only suggested solutions, with none there, leaves no stop option.
+                                   GetMember(f, "ChkNumIterations").Checked = False
+                                   GetMember(f, "ChkSuggestedSols").Checked = True
+                                   CallMember(f, "SaveOptions")
+                                   Assert.False(main.OptProblem.ValidOptions())
                                End Sub)
     End Sub
 

@@ -60,6 +60,9 @@ Public Class SimulationIFTests
                                    Assert.NotEqual(a, run(2, 2))
                                    Assert.False(sim.SimulationError)
                                    Assert.Empty(Messages)
+                                   Dim model As Object = GetMember(sim, "_oModel")
+                                   sim.ResetSimulation()
+                                   Assert.Equal(10, model.SIMAN.RunMaximumReplications)
                                End Sub)
     End Sub
 

@@ -177,6 +177,10 @@ Public Class SuggestedSolutionsTests
                                    p.ValidateUserSolutions()
                                    ' The control constraint holds; the one on a response waits for a run.
                                    Assert.Equal(SuggestedSolution.ConstraintFeasibleType.UNDETERMINED, ss.ConstraintFeasible)
+                                   Dim queue As DecisionVariable = p.FindVariableByName("MaxQueue")
+                                   queue.Type = DecisionVariable.VariableType.VARDISCRETE : queue.DiscreteStepSize = 0.1
+                                   ss.SetValue(queue, 0.3)
+                                   Assert.True(ss.ValidBounds())
                                End Sub)
     End Sub
 End Class
