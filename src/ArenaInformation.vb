@@ -112,7 +112,7 @@ Public Class ArenaInformation
 		reader.XmlResolver = Nothing
 		Dim var As SimulationVariable
 		Dim response As SimulationOutput
-		Dim temp As String
+		Dim attrText As String
 
 		' The first failure stops reading. Items parsed before it stay in the collections, and the
 		' exception is shown, not rethrown.
@@ -134,13 +134,13 @@ Public Class ArenaInformation
 								' ending the read. Parsing uses the current culture, so decimal
 								' separators follow the machine locale.
 								var.SymbolNumber = Integer.Parse(reader.Item(ATTR_NUMBER))
-								temp = reader.Item(ATTR_INITCAP)
+								attrText = reader.Item(ATTR_INITCAP)
 								' Only the exact text "Infinite" maps to positive infinity; any
 								' other text must parse as a number.
-								If String.Compare(temp, "Infinite") = 0 Then
+								If String.Compare(attrText, "Infinite") = 0 Then
 									var.CurrentValue = Double.PositiveInfinity
 								Else
-									var.CurrentValue = Double.Parse(temp)
+									var.CurrentValue = Double.Parse(attrText)
 								End If
 								SimulationVariables.Add(var)
 							End If
@@ -151,20 +151,20 @@ Public Class ArenaInformation
 								var.Category = reader.Item(ATTR_CATEGORY)
 								var.ControlName = reader.Item(ATTR_NAME)
 								var.ControlType = SimulationVariable.SimulationVariableType.VARIABLE
-								temp = reader.Item(ATTR_NUMBER)
+								attrText = reader.Item(ATTR_NUMBER)
 								' An empty number attribute is stored as -1; a missing one throws
 								' on Length.
-								If temp.Length > 0 Then
-									var.SymbolNumber = Integer.Parse(temp)
+								If attrText.Length > 0 Then
+									var.SymbolNumber = Integer.Parse(attrText)
 								Else
 									var.SymbolNumber = -1
 								End If
 								var.CurrentValue = 0.0
-								temp = reader.Item(ATTR_INITVALUE)
-								If String.Compare(temp, "Infinite") = 0 Then
+								attrText = reader.Item(ATTR_INITVALUE)
+								If String.Compare(attrText, "Infinite") = 0 Then
 									var.CurrentValue = Double.PositiveInfinity
 								Else
-									var.CurrentValue = Double.Parse(temp)
+									var.CurrentValue = Double.Parse(attrText)
 								End If
 								var.StartIndex = Integer.Parse(reader.Item(ATTR_STARTINDEX))
 								var.EndIndex = Integer.Parse(reader.Item(ATTR_ENDINDEX))
@@ -197,9 +197,9 @@ Public Class ArenaInformation
 								' "Variable" data-type node in the explorer tree.
 								response.DataType = "Variable"
 
-								temp = reader.Item(ATTR_NUMBER)
-								If temp.Length > 0 Then
-									response.SymbolNumber = Integer.Parse(temp)
+								attrText = reader.Item(ATTR_NUMBER)
+								If attrText.Length > 0 Then
+									response.SymbolNumber = Integer.Parse(attrText)
 								Else
 									response.SymbolNumber = -1
 								End If

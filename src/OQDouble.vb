@@ -175,9 +175,9 @@
 		''' 3.14. Both steps use the current culture.
 		''' </summary>
 		Public Function RoundToNPlaces(ByVal n As Integer) As Double
-			Dim myString As String = "F" + n.ToString
+			Dim formatString As String = "F" + n.ToString
 			Dim retval As Double
-			Dim str As String = Me.m_Value.ToString(myString)
+			Dim str As String = Me.m_Value.ToString(formatString)
 			retval = Convert.ToDouble(str)
 			Return retval
 		End Function

@@ -37,7 +37,7 @@ Public Class Optimization
     Private _numRankSelectSolutions As Integer
     Private _refinedSolutions As Boolean
 
-    Private _DisplayStuff As SolutionForm.UpdateDisplay
+    Private _DisplaySolutions As SolutionForm.UpdateDisplay
     Private _UpdateStatus As SolutionForm.UpdateStatus
     Private _UpdateEF As EfficientFrontierForm.UpdateEF
     Private _UpdateEFByIteration As EfficientFrontierForm.UpdateEFByIteration
@@ -76,7 +76,7 @@ Public Class Optimization
         _lastIteration = -1
         SetLicenseID(SimulationIF.OptQuestLicense)
 
-        _DisplayStuff = Nothing
+        _DisplaySolutions = Nothing
         _UpdateStatus = Nothing
         _DisplayReplications = Nothing
         _DisplayRankAndSelect = Nothing
@@ -154,10 +154,10 @@ Public Class Optimization
 
     Public Property DisplaySubroutine() As SolutionForm.UpdateDisplay
         Get
-            Return _DisplayStuff
+            Return _DisplaySolutions
         End Get
         Set(ByVal Value As SolutionForm.UpdateDisplay)
-            _DisplayStuff = Value
+            _DisplaySolutions = Value
         End Set
     End Property
 
@@ -967,8 +967,8 @@ Public Class Optimization
             If Not (_logWriter Is Nothing) Then
                 UpdateLogFile()
             End If
-            If Not (_DisplayStuff Is Nothing) Then
-                _DisplayStuff.Invoke()
+            If Not (_DisplaySolutions Is Nothing) Then
+                _DisplaySolutions.Invoke()
             End If
         Else
             ' With replications, the log and solution display update once per solution, on its
@@ -977,8 +977,8 @@ Public Class Optimization
                 If Not (_logWriter Is Nothing) Then
                     UpdateLogFile()
                 End If
-                If Not (_DisplayStuff Is Nothing) Then
-                    _DisplayStuff.Invoke()
+                If Not (_DisplaySolutions Is Nothing) Then
+                    _DisplaySolutions.Invoke()
                 End If
             Else
                 If Not (_UpdateStatus Is Nothing) Then

@@ -254,7 +254,7 @@ Public Class Options
 
     Sub New()
 
-        Dim TempFolder As String
+        Dim logFilePath As String
 
         Dim rm As ResourceManager
 
@@ -262,10 +262,10 @@ Public Class Options
         ' looks up its resources there.
         rm = New ResourceManager(MyStrings, Me.GetType().Assembly)
 
-        TempFolder = IO.Path.GetTempPath() + rm.GetString("STR_LOGFILE")
+        logFilePath = IO.Path.GetTempPath() + rm.GetString("STR_LOGFILE")
         ' The solutions log goes under the user's documents folder; the value assigned on the line
         ' above is replaced here.
-        TempFolder = Environment.GetFolderPath(Environment.SpecialFolder.Personal) & "\" & rm.GetString("STR_LOGFILE")
-        _SolutionsLogFile = TempFolder
+        logFilePath = Environment.GetFolderPath(Environment.SpecialFolder.Personal) & "\" & rm.GetString("STR_LOGFILE")
+        _SolutionsLogFile = logFilePath
     End Sub
 End Class

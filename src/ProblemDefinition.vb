@@ -190,33 +190,33 @@ Imports QualaVan.OptQuestNET
     ''' Each value inside a suggested solution is reset as well.
     ''' </summary>
     Public Sub ClearModifiedStatus()
-        Dim c As Constraint
-        Dim d As Objective
-        Dim e As OutputVariable
-        Dim f As SuggestedSolution
-        Dim g As SuggestedValue
-        Dim h As DecisionVariable
+        Dim con As Constraint
+        Dim obj As Objective
+        Dim ov As OutputVariable
+        Dim ss As SuggestedSolution
+        Dim sv As SuggestedValue
+        Dim dv As DecisionVariable
 
         'Sets the _Modified flag in the _ProbDef and every object within it to False 
         _Modified = False
-        For Each h In DecisionVars
-            h.Modified = False
+        For Each dv In DecisionVars
+            dv.Modified = False
         Next
-        For Each e In OutputVars
-            e.Modified = False
+        For Each ov In OutputVars
+            ov.Modified = False
         Next
-        For Each c In Constraints
-            c.Modified = False
+        For Each con In Constraints
+            con.Modified = False
         Next
-        For Each f In SuggestedSolutions
-            f.Modified = False
+        For Each ss In SuggestedSolutions
+            ss.Modified = False
             ' Suggested values carry their own flags, separate from the solution's flag.
-            For Each g In f.SuggestedValues
-                g.Modified = False
+            For Each sv In ss.SuggestedValues
+                sv.Modified = False
             Next
         Next
-        For Each d In Objectives
-            d.Modified = False
+        For Each obj In Objectives
+            obj.Modified = False
         Next
         Me.Options.Modified = False
     End Sub
@@ -444,9 +444,9 @@ Imports QualaVan.OptQuestNET
             Dim ov As New OutputVariable
             ov.Name = name
             For i = 0 To OutputVars.Count - 1
-                Dim sb As OutputVariable
-                sb = OutputVars.Item(i)
-                If (name < sb.Name) Then
+                Dim existingVar As OutputVariable
+                existingVar = OutputVars.Item(i)
+                If (name < existingVar.Name) Then
                     OutputVars.Insert(i, ov)
                     Exit For
                 End If
@@ -685,8 +685,8 @@ Imports QualaVan.OptQuestNET
             Dim i As Integer
             For i = 0 To sortedRows.Length - 1
                 Dim dr As DataRow = sortedRows(i)
-                Dim con2 As Constraint = CType(dr(1), Constraint)
-                Constraints.Add(con2)
+                Dim sortedCon As Constraint = CType(dr(1), Constraint)
+                Constraints.Add(sortedCon)
             Next
         Catch ex As Exception
             OptQuestEx.ShowException(ex)
@@ -812,8 +812,8 @@ Imports QualaVan.OptQuestNET
             Dim i As Integer
             For i = 0 To sortedRows.Length - 1
                 Dim dr As DataRow = sortedRows(i)
-                Dim obj2 As Objective = CType(dr(1), Objective)
-                Objectives.Add(obj2)
+                Dim sortedObj As Objective = CType(dr(1), Objective)
+                Objectives.Add(sortedObj)
             Next
         Catch ex As Exception
             OptQuestEx.ShowException(ex)

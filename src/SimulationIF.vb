@@ -559,7 +559,7 @@ Public Class SimulationIF
             'next statement may fix getting different values for text vs. stat collector
             CType(_oModel, Arena.IModel).SIMAN.InitializeStatisticsBetweenReplications = True
 
-            CType(_oModel, Arena.Model).PreviousReplications = completedReplications
+            _oModel.PreviousReplications = completedReplications
         Catch ex As Exception
             OptQuestEx.ShowException(ex)
             Throw ex
@@ -658,17 +658,17 @@ Public Class SimulationIF
             Try
                 ' A failure here is reported as an invalid license, and End then terminates the
                 ' whole process.
-                CType(_oModel, Arena.Model).PreviousReplications = 0
+                _oModel.PreviousReplications = 0
             Catch ex As Exception
                 MessageBox.Show(rm.GetString("STR_INVALIDLICENSE"), rm.GetString("STR_ERROR"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End
             End Try
 
-            m_modelLogic = CType(_oModel, Arena.Model).ModelLogic
+            m_modelLogic = _oModel.ModelLogic
 
             'Check for exceeded Demo version limitations.
             If _DemoVersion Then
-                If CType(_oModel, Arena.Model).AreDemoLimitsExceeded Then
+                If _oModel.AreDemoLimitsExceeded Then
                     MessageBox.Show(rm.GetString("STR_DEMOLIMITS"), rm.GetString("STR_ERROR"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                     _problem.LoadFailed = True
                     Exit Sub
@@ -677,30 +677,30 @@ Public Class SimulationIF
 
             ' Waits while the model initializes and checks. Any state other than Active afterward
             ' means the model has errors.
-            CType(_oModel, Arena.Model).StartOver()
-            While CType(_oModel, Arena.Model).State = Arena.smStateType.smStateInitializing Or CType(_oModel, Arena.Model).State = Arena.smStateType.smStateChecking
+            _oModel.StartOver()
+            While _oModel.State = Arena.smStateType.smStateInitializing Or _oModel.State = Arena.smStateType.smStateChecking
                 System.Windows.Forms.Application.DoEvents()
             End While
 
-            If CType(_oModel, Arena.Model).State <> Arena.smStateType.smStateActive Then
-                MessageBox.Show(CType(_oModel, Arena.Model).Name & rm.GetString("STR_MODELERRORS"), rm.GetString("STR_ERROR"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            If _oModel.State <> Arena.smStateType.smStateActive Then
+                MessageBox.Show(_oModel.Name & rm.GetString("STR_MODELERRORS"), rm.GetString("STR_ERROR"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 _problem.LoadFailed = True
                 Exit Sub
             End If
 
             _versionNumber = CType(m_oArena, Arena.IArenaApp).Version
-            _ModelName = CType(_oModel, Arena.Model).FullName
+            _ModelName = _oModel.FullName
             System.Windows.Forms.Application.DoEvents()
 
             ' Saved before QuietMode and RunInFullScreenMode are changed below, so ResetSimulation
             ' can restore what the user had.
             _DefaultQuietMode = CType(_oModel, Arena.IModel).QuietMode
-            _DefaultBatchMode = CType(_oModel, Arena.Model).BatchMode
+            _DefaultBatchMode = _oModel.BatchMode
             _DefaultPause = CType(_oModel, Arena.IModel).PauseBetweenReplications
-            _DefaultRunInFullScreen = CType(_oModel, Arena.Model).RunInFullScreenMode
-            CType(_oModel, Arena.Model).QuietMode = True
+            _DefaultRunInFullScreen = _oModel.RunInFullScreenMode
+            _oModel.QuietMode = True
 
-            CType(_oModel, Arena.Model).RunInFullScreenMode = False
+            _oModel.RunInFullScreenMode = False
 
             _ArenaStop = False
             _ArenaError = False
@@ -742,13 +742,13 @@ Public Class SimulationIF
             ArenaEnd()
             If Not _oModel Is Nothing Then
 
-                CType(_oModel, Arena.Model).End()
-                CType(_oModel, Arena.Model).QuietMode = _DefaultQuietMode
-                CType(_oModel, Arena.Model).BatchMode = _DefaultBatchMode
-                CType(_oModel, Arena.Model).PauseBetweenReplications = _DefaultPause
-                CType(_oModel, Arena.Model).RunInFullScreenMode = _DefaultRunInFullScreen
+                _oModel.End()
+                _oModel.QuietMode = _DefaultQuietMode
+                _oModel.BatchMode = _DefaultBatchMode
+                _oModel.PauseBetweenReplications = _DefaultPause
+                _oModel.RunInFullScreenMode = _DefaultRunInFullScreen
                 CType(_oModel, Arena.IModel).SIMAN.RunMaximumReplications = _DefaultRunMaximumReplications
-                CType(_oModel, Arena.Model).PreviousReplications = 0
+                _oModel.PreviousReplications = 0
 
             End If
 
@@ -776,8 +776,8 @@ Public Class SimulationIF
             ' Cleared before StartOver so that a flag left from an earlier start cannot end the
             ' wait early.
             _EventStartOver = False
-            CType(_oModel, Arena.Model).End()
-            CType(_oModel, Arena.Model).StartOver()
+            _oModel.End()
+            _oModel.StartOver()
             While Not _EventStartOver
                 If _ArenaStop Then
                     Exit Sub
@@ -825,7 +825,7 @@ Public Class SimulationIF
                     ' A break shows the animation again and counts as a finished replication, so
                     ' RunSimulation stops waiting.
                     Case DISPID_Break
-                        CType(_oModel, Arena.Model).QuietMode = False
+                        _oModel.QuietMode = False
                         _EventReplicationComplete = True
                     Case DISPID_ClearStats
                         _EventStartOver = True
@@ -1090,19 +1090,19 @@ Public Class SimulationIF
     ''' </summary>
     Function ArrayExists(ByVal model As ProblemDefinition, ByVal arrayElement As SimulationOutput) As Boolean
         'check if array already exists 
-        Dim specialOutput As OutputVariable
+        Dim modelOutput As OutputVariable
         Try
-            For Each specialOutput In model.OutputVars
-                If specialOutput.SimulationOutput.ArrayType = SimulationOutput.ArenaOutElementType.ARRAY Then 'find arrays not array elements
-                    If specialOutput.SimulationOutput.ResponseName = arrayElement.ResponseName Then 'find same name
-                        If specialOutput.SimulationOutput.ResponseType = arrayElement.ResponseType Then 'find same type
+            For Each modelOutput In model.OutputVars
+                If modelOutput.SimulationOutput.ArrayType = SimulationOutput.ArenaOutElementType.ARRAY Then 'find arrays not array elements
+                    If modelOutput.SimulationOutput.ResponseName = arrayElement.ResponseName Then 'find same name
+                        If modelOutput.SimulationOutput.ResponseType = arrayElement.ResponseType Then 'find same type
                             If arrayElement.Category.Length = 0 Then
                                 'return true and fill in category
-                                arrayElement.Category = specialOutput.SimulationOutput.Category
+                                arrayElement.Category = modelOutput.SimulationOutput.Category
                                 Return True
                             Else
                                 'return true if same category
-                                If specialOutput.SimulationOutput.Category = arrayElement.Category Then
+                                If modelOutput.SimulationOutput.Category = arrayElement.Category Then
                                     Return True
                                 End If
                             End If
@@ -1110,7 +1110,7 @@ Public Class SimulationIF
 
                     End If
                 End If
-            Next specialOutput
+            Next modelOutput
             'array of the same type wasn't found so return false
             Return False
         Catch ex As Exception
@@ -1128,11 +1128,11 @@ Public Class SimulationIF
         Try
             'subroutine for ending the simulation whenever pausing is OK
             Dim i As Integer
-            Select Case CType(_oModel, Arena.Model).State
+            Select Case _oModel.State
                 Case Arena.smStateType.smStateUnconnected
                 Case Arena.smStateType.smStateActive
                     _EventStepDone = False
-                    CType(_oModel, Arena.Model).Step()
+                    _oModel.Step()
                     For i = 1 To 10000      'wait for step to complete
                         System.Windows.Forms.Application.DoEvents()
                         If _EventStepDone Then
@@ -1175,14 +1175,14 @@ Public Class SimulationIF
 
         Try
 
-            CType(_oModel, Arena.Model).QuietMode = True
-            CType(_oModel, Arena.Model).BatchMode = True
+            _oModel.QuietMode = True
+            _oModel.BatchMode = True
 
             Call ArenaStartOver()
 
-            CType(_oModel, Arena.Model).PauseBetweenReplications = True
-            CType(_oModel, Arena.Model).SIMAN.RunMaximumReplications = 2
-            CType(_oModel, Arena.Model).SIMAN.RunEndTime = _ArenaLengthofReplication
+            _oModel.PauseBetweenReplications = True
+            _oModel.SIMAN.RunMaximumReplications = 2
+            _oModel.SIMAN.RunEndTime = _ArenaLengthofReplication
 
             ' Only included array elements need their symbol numbers resolved before values are
             ' written.
@@ -1218,9 +1218,9 @@ Public Class SimulationIF
                 Exit Sub
             End If
             If simVar.Dim2 = -1 Then
-                symNum = CType(_oModel, Arena.Model).SIMAN.SymbolNumber(simVar.ControlName, simVar.Dim1, 0)
+                symNum = _oModel.SIMAN.SymbolNumber(simVar.ControlName, simVar.Dim1, 0)
             Else
-                symNum = CType(_oModel, Arena.Model).SIMAN.SymbolNumber(simVar.ControlName, simVar.Dim1, simVar.Dim2)
+                symNum = _oModel.SIMAN.SymbolNumber(simVar.ControlName, simVar.Dim1, simVar.Dim2)
             End If
             simVar.SymbolNumber = symNum
             Exit Sub

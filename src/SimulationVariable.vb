@@ -389,9 +389,9 @@ Public Class SimulationVariable
     ''' negative count, so no zeros are added.
     ''' </summary>
     Public Shared Function NumLeadingZeros(ByVal value As Integer, ByVal maxValue As Integer) As Integer
-        Dim tmpStr As String = value.ToString
+        Dim valueStr As String = value.ToString
         Dim maxStr As String = maxValue.ToString
-        Return (maxStr.Length - tmpStr.Length)
+        Return (maxStr.Length - valueStr.Length)
     End Function
 #End Region
 

@@ -251,7 +251,7 @@ Public Class SuggestedSolution
 #End Region
 
     Public Sub SetEqual(ByVal original As SuggestedSolution)
-        Dim curDecVar As SuggestedValue
+        Dim curValue As SuggestedValue
 
         Me.m_Name = original.Name
 
@@ -263,53 +263,53 @@ Public Class SuggestedSolution
 
         ' Only variables already held by this solution are updated; a value present only in
         ' original is not added here, and original.GetValue adds a missing entry to original.
-        For Each curDecVar In Me.SuggestedValues
-            curDecVar.Value = original.GetValue(curDecVar.VarID)
+        For Each curValue In Me.SuggestedValues
+            curValue.Value = original.GetValue(curValue.VarID)
         Next
     End Sub
 
     Public Function GetValue(ByVal varID As Long) As Double
-        Dim curdecvar As SuggestedValue
+        Dim curValue As SuggestedValue
 
         'need to find the SuggestedValue class related to variable.  If it exists,
         'return it, otherwise, add the variable to the collection and then return the value
-        For Each curdecVar In Me.m_suggestedValues
-            If curdecVar.VarID = varID Then
-                Return curdecVar.Value
+        For Each curValue In Me.m_suggestedValues
+            If curValue.VarID = varID Then
+                Return curValue.Value
             End If
         Next
 
         'if the value does not already exist, then need to add it
-        curdecVar = New SuggestedValue
-        curdecVar.VarID = varID
+        curValue = New SuggestedValue
+        curValue.VarID = varID
         For Each tempdedVar As DecisionVariable In Me.DecVars
             If tempdedVar.VarID = varID Then
-                curdecVar.Value = tempdedVar.SuggestedValue
+                curValue.Value = tempdedVar.SuggestedValue
                 Exit For
             End If
         Next
-        Me.m_suggestedValues.Add(curdecVar)
+        Me.m_suggestedValues.Add(curValue)
 
-        Return curdecVar.Value
+        Return curValue.Value
     End Function
     Public Sub SetValue(ByVal theVar As DecisionVariable, ByVal value As Double)
-        Dim curdecvar As SuggestedValue
+        Dim curValue As SuggestedValue
 
         'need to find the SuggestedValue class related to variable.  If it exists,
         'set its value and exit, otherwise, add the variable to the collection and then set the value
-        For Each curdecVar In Me.m_suggestedValues
-            If curdecVar.VarID = theVar.VarID Then
+        For Each curValue In Me.m_suggestedValues
+            If curValue.VarID = theVar.VarID Then
                 ' The Modified flag of the solution itself is not set here.
-                curdecvar.Value = value
+                curValue.Value = value
                 Return
             End If
         Next
 
         'if the value does not already exist, then need to add it
-        curdecVar = New SuggestedValue
-        curdecVar.VarID = theVar.VarID
-        curdecvar.Value = value
-        Me.m_suggestedValues.Add(curdecVar)
+        curValue = New SuggestedValue
+        curValue.VarID = theVar.VarID
+        curValue.Value = value
+        Me.m_suggestedValues.Add(curValue)
 
     End Sub
     Public Function AreEqual(ByVal sol As SuggestedSolution) As Boolean

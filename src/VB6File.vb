@@ -225,8 +225,8 @@ Public Class VB6File
                 Dim indexAString As String = varName.Substring(index + 1, commaIndex - index - 1)
                 index1 = Convert.ToInt32(indexAString)
 
-                Dim secondNumIndex As String = varName.Substring(commaIndex + 1, closeIndex - commaIndex - 1)
-                index2 = Convert.ToInt32(secondNumIndex)
+                Dim indexBString As String = varName.Substring(commaIndex + 1, closeIndex - commaIndex - 1)
+                index2 = Convert.ToInt32(indexBString)
             Else
                 ' this is 1 dimensional (indicated by index 2 = -1)
                 index2 = -1
@@ -332,7 +332,7 @@ Public Class VB6File
         Dim objective As Objective
         Dim outputVar As OutputVariable
         Dim startPoint As Integer = 0
-        Dim index2 As Integer
+        Dim commaIndex As Integer
         Dim strValue As String
         Dim iNumRequirements As Integer
 
@@ -366,8 +366,8 @@ Public Class VB6File
             strLine = sr.ReadLine()
             ' As in CreateRequirement, the comma that ends the name is searched for after "]", so
             ' a comma inside "[1,2]" is not taken as the separator. startPoint is still 0 here.
-            index2 = strLine.IndexOf(",", Math.Max(strLine.IndexOf("]"), 0))
-            strValue = strLine.Substring(startPoint, index2)
+            commaIndex = strLine.IndexOf(",", Math.Max(strLine.IndexOf("]"), 0))
+            strValue = strLine.Substring(startPoint, commaIndex)
             outputVar = problem.AddOutputVariable
             outputVar.Name = strValue.Trim()
 
@@ -379,9 +379,9 @@ Public Class VB6File
             objective.Expression = outputVar.BracketedName
 
             'Get Requirement Type
-            startPoint = index2 + 1
-            index2 = strLine.IndexOf(",", startPoint)
-            strValue = strLine.Substring(startPoint, index2 - startPoint)
+            startPoint = commaIndex + 1
+            commaIndex = strLine.IndexOf(",", startPoint)
+            strValue = strLine.Substring(startPoint, commaIndex - startPoint)
 
             ' The type word follows the first double space in the field. For example, "…  Tally"
             ' trims to "Tally".
@@ -418,7 +418,7 @@ Public Class VB6File
         Dim lowMove As Boolean = False
         Dim upperMove As Boolean = False
         Dim numSteps, j As Integer
-        Dim move, move2 As Double
+        Dim move, boundValue As Double
         Try
             Dim rmStrings As New System.Resources.ResourceManager(MyStrings, Me.GetType.Assembly)
 
@@ -510,20 +510,20 @@ Public Class VB6File
                 move = (lupper - llower) / (numSteps - 1)
                 If (upperMove) Then
                     'Do a Bunch of constraints
-                    move2 = lupper
-                    c.Expression = "[" & requirement.Name & "] <= (" & move2.ToString
+                    boundValue = lupper
+                    c.Expression = "[" & requirement.Name & "] <= (" & boundValue.ToString
                     For iIndex = 0 To numSteps - 2
-                        move2 = move2 - move
-                        c.Expression &= ", " & move2.ToString
+                        boundValue = boundValue - move
+                        c.Expression &= ", " & boundValue.ToString
                     Next
                     c.Expression &= ")"
                 Else
                     'Do a Bunch of constraints
-                    move2 = llower
-                    c.Expression = "(" & move2.ToString
+                    boundValue = llower
+                    c.Expression = "(" & boundValue.ToString
                     For iIndex = 0 To numSteps - 2
-                        move2 = move2 + move
-                        c.Expression &= ", " & move2.ToString
+                        boundValue = boundValue + move
+                        c.Expression &= ", " & boundValue.ToString
                     Next
                     c.Expression &= ") <= [" & requirement.Name & "]"
                 End If
