@@ -84,24 +84,24 @@ Public Class ArenaExplorerForm
 	Protected Overrides Function GetParentNode(ByVal obj As Object) As System.Windows.Forms.TreeNode
 		Try
 			If TypeOf (obj) Is DecisionVariable Then
-				Dim st As String
+				Dim category As String
 				Dim subTree As System.Windows.Forms.TreeNodeCollection
 
 				' find the proper category node under which to place this variable
 				subTree = m_Explorer(m_VariablesNodeIndex).Node.Nodes
-				st = CType(obj, DecisionVariable).SimulationVar.Category
-				Dim subNode As System.Windows.Forms.TreeNode = FindSubNode(st, subTree)
+				category = CType(obj, DecisionVariable).SimulationVar.Category
+				Dim subNode As System.Windows.Forms.TreeNode = FindSubNode(category, subTree)
 				' An existing category node is reused, so each category label appears only once
 				' under the variables node.
 				If Not subNode Is Nothing Then Return subNode
 
 				' new node, create and add it, and add new ExplorerNode at END of variables
-				subNode = New System.Windows.Forms.TreeNode(st)
+				subNode = New System.Windows.Forms.TreeNode(category)
 				' The tag holds the object that caused the node to be created.
 				subNode.Tag = obj
 				Dim eNode As New ExplorerNode
 				eNode.Node = subNode
-				eNode.NodeForm = New ArenaVariableListForm(Me, st)
+				eNode.NodeForm = New ArenaVariableListForm(Me, category)
 				CType(eNode.NodeForm, VariableListForm).Variables = m_ProblemDefn.DecisionVars
 				' Appending leaves earlier entries, and indices such as m_VariablesNodeIndex,
 				' where they are.
@@ -112,13 +112,13 @@ Public Class ArenaExplorerForm
 				Return subNode
 
 			ElseIf TypeOf obj Is DecisionVariableCollection Then
-				Dim st As String
+				Dim category As String
 				Dim subTree As System.Windows.Forms.TreeNodeCollection
 				Dim vars As DecisionVariableCollection = obj
 				' Reads the first element, so the collection must not be empty.
-				st = vars(0).SimulationVar.Category
+				category = vars(0).SimulationVar.Category
 				For Each var As DecisionVariable In vars
-					If Not String.Equals(st, var.SimulationVar.Category) Then
+					If Not String.Equals(category, var.SimulationVar.Category) Then
 						' Mixed categories have no common category node, so the root variables
 						' node is used.
 						Return m_Explorer(m_VariablesNodeIndex).Node
@@ -130,28 +130,28 @@ Public Class ArenaExplorerForm
 				subTree = m_Explorer(m_VariablesNodeIndex).Node.Nodes
 				' Unlike the single-variable branch, no node is created here, so this is Nothing
 				' when the category has no node yet.
-				Dim subNode As System.Windows.Forms.TreeNode = FindSubNode(st, subTree)
+				Dim subNode As System.Windows.Forms.TreeNode = FindSubNode(category, subTree)
 				Return subNode
 
 			ElseIf TypeOf (obj) Is OutputVariable Then
 				' Outputs nest two levels deep: category X with data types A and B gives Outputs >
 				' X > A and Outputs > X > B.
-				Dim responseType As SimulationOutput = CType(obj, OutputVariable).SimulationOutput
+				Dim simOutput As SimulationOutput = CType(obj, OutputVariable).SimulationOutput
 				Dim subTree As System.Windows.Forms.TreeNodeCollection
 
 				' find the proper category node under which to place this variable
 				subTree = m_Explorer(m_OutputsNodeIndex).Node.Nodes
-				Dim subNode As System.Windows.Forms.TreeNode = FindSubNode(responseType.Category, subTree)
+				Dim subNode As System.Windows.Forms.TreeNode = FindSubNode(simOutput.Category, subTree)
 
 				If subNode Is Nothing Then
 					' new node, create and add it, and add new ExplorerNode
-					subNode = New System.Windows.Forms.TreeNode(responseType.Category)
+					subNode = New System.Windows.Forms.TreeNode(simOutput.Category)
 					subNode.Tag = obj
 					Dim eNode As New ExplorerNode
 					eNode.Node = subNode
 					' The category-level form gets an empty data type; the data-type node below
 					' gets both values.
-					eNode.NodeForm = New ArenaOutputVariableListForm(Me, responseType.Category, "")
+					eNode.NodeForm = New ArenaOutputVariableListForm(Me, simOutput.Category, "")
 					m_Explorer.Add(eNode)
 
 					' add it to the node and to the ListView
@@ -160,15 +160,15 @@ Public Class ArenaExplorerForm
 
 				' find the proper datatype category node under which to place this response variable	
 				subTree = subNode.Nodes
-				Dim subOutNode As System.Windows.Forms.TreeNode = FindSubNode(responseType.DataType, subTree)
+				Dim subOutNode As System.Windows.Forms.TreeNode = FindSubNode(simOutput.DataType, subTree)
 
 				If subOutNode Is Nothing Then
 					' no child node found for this datatype, create it
-					subOutNode = New System.Windows.Forms.TreeNode(responseType.DataType)
+					subOutNode = New System.Windows.Forms.TreeNode(simOutput.DataType)
 					subOutNode.Tag = obj
 					Dim eNode As New ExplorerNode
 					eNode.Node = subOutNode
-					eNode.NodeForm = New ArenaOutputVariableListForm(Me, responseType.Category, responseType.DataType)
+					eNode.NodeForm = New ArenaOutputVariableListForm(Me, simOutput.Category, simOutput.DataType)
 					m_Explorer.Add(eNode)
 
 					' add it to the node and alphabetize it

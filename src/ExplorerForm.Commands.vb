@@ -172,7 +172,7 @@ Partial Public Class ExplorerForm
 
             'Update tool bar and menus
             ndx = ToolBarMain.Buttons.IndexOf(UndoButton)
-            btn = CType(ToolBarMain.Buttons.Item(ndx), ToolBarButton)
+            btn = ToolBarMain.Buttons.Item(ndx)
             If m_undoStack.Count > 0 Then
                 btn.Enabled = True
             Else
@@ -548,7 +548,7 @@ Partial Public Class ExplorerForm
         If OptInProgress Then
             Dim rm As ResourceManager = New ResourceManager(MyStrings, Me.GetType().Assembly)
             'Check if they really want to stop
-            result = CType(MessageBox.Show(rm.GetString("STR_STOPOPT"), "", MessageBoxButtons.YesNo, MessageBoxIcon.Question), DialogResult)
+            result = MessageBox.Show(rm.GetString("STR_STOPOPT"), "", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
             If result = DialogResult.Yes Then
                 m_opt.UserStoppedOpt = True
             End If
@@ -641,7 +641,7 @@ Partial Public Class ExplorerForm
     '----------------------------------------------------------------------------
     Protected Sub NewOptFile()
 
-        Dim curTime As DateTime
+        Dim endTime As DateTime
 
         Try
             ' Display localized resource strings.
@@ -693,7 +693,7 @@ Partial Public Class ExplorerForm
             'Force our screen to be displayed.
             '----------------------------------
             '2 seconds from now...
-            curTime = System.DateTime.Now.AddSeconds(2)
+            endTime = System.DateTime.Now.AddSeconds(2)
 
             'Load the form model data and initialize the optimization.
             '--------------------------------------------------------
@@ -718,7 +718,7 @@ Partial Public Class ExplorerForm
                 'Force our screen to be displayed.
                 Dim currTime As DateTime
                 currTime = System.DateTime.Now
-                Do While currTime < curTime
+                Do While currTime < endTime
                     Application.DoEvents()
                     currTime = System.DateTime.Now
                 Loop
@@ -804,7 +804,7 @@ Partial Public Class ExplorerForm
     '-------------------
     Protected Sub LoadOptFile(ByVal filePath As String)
 
-        Dim curTime As DateTime
+        Dim endTime As DateTime
 
         Try
 
@@ -833,7 +833,7 @@ Partial Public Class ExplorerForm
             'Force our screen to be displayed.
             '----------------------------------
             '2 seconds from now...
-            curTime = System.DateTime.Now.AddSeconds(2)
+            endTime = System.DateTime.Now.AddSeconds(2)
 
             'Load the form model data and initialize the optimization.
             '--------------------------------------------------------
@@ -847,7 +847,7 @@ Partial Public Class ExplorerForm
             'Force our screen to be displayed.
             Dim currTime As DateTime
             currTime = System.DateTime.Now
-            Do While currTime < curTime
+            Do While currTime < endTime
                 Application.DoEvents()
                 currTime = System.DateTime.Now
             Loop

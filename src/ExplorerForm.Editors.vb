@@ -189,8 +189,6 @@ Partial Public Class ExplorerForm
 
     Protected Overridable Sub InitForm()
         Try
-            Dim RM As New ResourceManager(MyStrings, MyClass.GetType.Assembly)
-
             Me.Text = Application.ProductName
 
             Me.TreeView1.Visible = False

@@ -502,10 +502,10 @@ Partial Public Class ExplorerForm
             ' Same order as for constraints: assign the problem first, then add each objective to
             ' the tree and the list.
             CType(m_Explorer(m_ObjectivesNodeIndex).NodeForm, ObjectiveListForm).Problem = m_ProblemDefn
-            Dim objconst As Objective
-            For Each objconst In m_ProblemDefn.Objectives
-                AddObjectToTree(objconst)
-                AddObjectToListView(objconst)
+            Dim objective As Objective
+            For Each objective In m_ProblemDefn.Objectives
+                AddObjectToTree(objective)
+                AddObjectToListView(objective)
             Next
         Catch ex As Exception
             OptQuestEx.ShowException(ex)
@@ -1081,8 +1081,8 @@ Partial Public Class ExplorerForm
             End If
             ' Cancel from the save prompt keeps the selection on the current node and the editor
             ' open.
-            Dim DialogResult As DialogResult = SaveEditorChanges(True)
-            If DialogResult = DialogResult.Cancel Then e.Cancel = True
+            Dim result As DialogResult = SaveEditorChanges(True)
+            If result = DialogResult.Cancel Then e.Cancel = True
         Catch ex As Exception
             OptQuestEx.ShowException(ex)
         End Try

@@ -314,15 +314,15 @@ Partial Public Class ExplorerForm
             Next
 
             Dim arenaSolution As COptQuestSolution
-            Dim n As String
+            Dim nodeText As String
 
-            arenaSolution = opt.GetNthBestSolution(CInt(solution))
+            arenaSolution = opt.GetNthBestSolution(solution)
 
             ' The label is the resource text, a space and the iteration of the solution, such as
             ' "<text> 37" for iteration 37.
-            n = rm.GetString("STR_ONESOLUTION") + " " + arenaSolution.GetIteration.ToString
+            nodeText = rm.GetString("STR_ONESOLUTION") + " " + arenaSolution.GetIteration.ToString
 
-            tNode = New TreeNode(n)
+            tNode = New TreeNode(nodeText)
             tNode.Tag = solution
             subTree.Nodes.Add(tNode)
             subTree.Expand()
@@ -525,8 +525,6 @@ Partial Public Class ExplorerForm
                     parentNode.Nodes.Add(oldNode)
                     m_deletingTreeNode = False
                 End If
-            Else
-                Dim msg As String = "Node " + newName + " not found"
             End If
 
         Catch ex As Exception
@@ -576,7 +574,6 @@ Partial Public Class ExplorerForm
     End Sub
 
     Protected Sub DeleteObjectFromTree(ByVal obj As Object)
-        Dim txt As String = ""
         Try
 
             ' Set before the early exits too; the Finally block always clears it.
@@ -589,12 +586,10 @@ Partial Public Class ExplorerForm
                 Exit Sub
             End If
 
-            Dim oldTree = FindNodeInTree(obj)
-            If oldTree IsNot Nothing Then
-                oldTree.Tag = Nothing
-                oldTree.Remove()
-            Else
-                Dim errMsg As String = "Node " + txt + " not found"
+            Dim oldNode = FindNodeInTree(obj)
+            If oldNode IsNot Nothing Then
+                oldNode.Tag = Nothing
+                oldNode.Remove()
             End If
         Catch ex As Exception
             OptQuestEx.ShowException(ex)
@@ -719,12 +714,12 @@ Partial Public Class ExplorerForm
 
     Public Sub SaveIncludeChanges()
         Dim f = ActiveMdiChild
-        Dim dnFlag = False
-        Dim dvFlag = False
+        Dim variableIncludesChanged = False
+        Dim outputIncludesChanged = False
         If TypeOf f Is VariableListForm Then
-            dnFlag = CType(f, VariableListForm).UpdateIncludes() ' If the include flags have been updated then the cost or benefit expression could be in error.
+            variableIncludesChanged = CType(f, VariableListForm).UpdateIncludes() ' If the include flags have been updated then the cost or benefit expression could be in error.
         ElseIf TypeOf f Is OutputVariableListForm Then
-            dvFlag = CType(f, OutputVariableListForm).UpdateIncludes() ' If the include flags have been updated then an objective may point to an included variable.
+            outputIncludesChanged = CType(f, OutputVariableListForm).UpdateIncludes() ' If the include flags have been updated then an objective may point to an included variable.
         ElseIf TypeOf f Is ConstraintListForm Then
             CType(f, ConstraintListForm).UpdateIncludes()
         ElseIf TypeOf f Is ObjectiveListForm Then
@@ -735,7 +730,7 @@ Partial Public Class ExplorerForm
         End If
         ' Only changes in variable or output includes trigger revalidation; the other list forms
         ' do not.
-        If dnFlag OrElse dvFlag Then
+        If variableIncludesChanged OrElse outputIncludesChanged Then
             ' An included variable was included or excluded from the model, so the objective expressions
             ' may be affected.  Revalidate.
             m_ProblemDefn.ValidateProblem()
