@@ -103,21 +103,21 @@ Public Class AdvancedOptimizationForm
     End Sub
     Private Sub Radio_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioNone.CheckedChanged, RadioReplications.CheckedChanged, RadioRankSelect.CheckedChanged
         Try
-            Dim P As ExplorerForm = CType(MdiParent, ExplorerForm)
+            Dim explorer As ExplorerForm = CType(MdiParent, ExplorerForm)
             ' InitializeComponent checks RadioNone before the constructor sets MdiParent, so this
             ' handler first runs with no parent and must leave the controls alone.
-            If P Is Nothing Then Return
+            If explorer Is Nothing Then Return
             ' Every option starts from all inputs disabled, then enables only its own group.
             Call DisableControls()
             If RadioNone.Checked Then
-                P.EnableRefineSolutionsMenuAndToolbar(False)
+                explorer.EnableRefineSolutionsMenuAndToolbar(False)
                 Return
             End If
             If RadioReplications.Checked Then
                 NumMaxReps.Enabled = True
                 NumRepSolutions.Enabled = True
                 BtnRunAdv.Enabled = True
-                P.EnableRefineSolutionsMenuAndToolbar(True)
+                explorer.EnableRefineSolutionsMenuAndToolbar(True)
                 Return
             End If
             If RadioRankSelect.Checked Then
@@ -126,7 +126,7 @@ Public Class AdvancedOptimizationForm
                 IZone.Enabled = True
                 ComboProb.Enabled = True
                 BtnRunAdv.Enabled = True
-                P.EnableRefineSolutionsMenuAndToolbar(True)
+                explorer.EnableRefineSolutionsMenuAndToolbar(True)
                 Return
             End If
         Catch ex As Exception
@@ -147,14 +147,14 @@ Public Class AdvancedOptimizationForm
                 ' No group separator is taken, so a period typed where the decimal mark is a comma
                 ' is refused rather than read as a thousands mark.
                 Dim iz As Double = Double.Parse(IZone.Text, Globalization.NumberStyles.Float)
-                Dim str As String
-                Dim Prb As Double
+                Dim percentText As String
+                Dim probability As Double
                 ' Keeps the text before "%", e.g. "99.9%" gives 99.9 and then 0.999. Every
                 ' ComboProb item must contain "%", and the items are written with a period.
-                str = ComboProb.Text.Substring(0, ComboProb.Text.IndexOf("%"))
-                Prb = Double.Parse(str, Globalization.CultureInfo.InvariantCulture) / 100
+                percentText = ComboProb.Text.Substring(0, ComboProb.Text.IndexOf("%"))
+                probability = Double.Parse(percentText, Globalization.CultureInfo.InvariantCulture) / 100
                 Me.Enabled = False
-                CType(MdiParent, ExplorerForm).RunRankAndSelect(iz, Prb, CInt(NumRSReps.Text), CInt(NumRSSolCount.Text))
+                CType(MdiParent, ExplorerForm).RunRankAndSelect(iz, probability, CInt(NumRSReps.Text), CInt(NumRSSolCount.Text))
             End If
         Catch oqe As COptQuestException
             OptQuestEx.ShowOQExException(oqe)

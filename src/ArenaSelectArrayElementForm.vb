@@ -134,15 +134,15 @@ Public Class ArenaSelectArrayElementForm
             ' Text is parsed rather than Value, so a typed number outside the bounds is reported
             ' as typed. Empty text makes Parse throw, which the catch reports while the dialog
             ' stays open.
-            Dim num As Integer = Integer.Parse(Me.NumDim1.Text)
-            If num > NumDim1.Tag(1) OrElse num < NumDim1.Tag(0) Then
+            Dim dimIndex As Integer = Integer.Parse(Me.NumDim1.Text)
+            If dimIndex > NumDim1.Tag(1) OrElse dimIndex < NumDim1.Tag(0) Then
                 MessageBox.Show(resourceManager.GetString("STR_ROWERR"), resourceManager.GetString("STR_ERROR"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return
             End If
 
             If Me.NumDim2.Visible Then
-                num = Integer.Parse(Me.NumDim2.Text)
-                If num > NumDim2.Tag(1) OrElse num < NumDim2.Tag(0) Then
+                dimIndex = Integer.Parse(Me.NumDim2.Text)
+                If dimIndex > NumDim2.Tag(1) OrElse dimIndex < NumDim2.Tag(0) Then
                     MessageBox.Show(resourceManager.GetString("STR_COLERR"), resourceManager.GetString("STR_ERROR"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Return
                 End If

@@ -55,7 +55,7 @@ Partial Public Class ArenaVariableListForm
     ''' <summary>
     ''' Holds ControlTypeAsText, shown under the STR_ELEMENT header.
     ''' </summary>
-    Protected ReadOnly Property ArenaControlType() As Integer
+    Protected ReadOnly Property ArenaControlTypeColumn() As Integer
         Get
             Return 3
         End Get
@@ -175,7 +175,7 @@ Partial Public Class ArenaVariableListForm
             row(Me.IncludeColumn) = var.Included
             row(Me.CategoryColumn) = var.SimulationVar.Category
             row(Me.NameColumn) = var.Name
-            row(Me.ArenaControlType) = var.SimulationVar.ControlTypeAsText
+            row(Me.ArenaControlTypeColumn) = var.SimulationVar.ControlTypeAsText
             ' Array rows show the localized array label instead of the variable's own type.
             If var.SimulationVar.ArrayType = SimulationVariable.ArenaVarElementType.ARRAY Then
                 row(Me.TypeColumn) = strings.GetString("STR_ARRAY")
@@ -239,12 +239,12 @@ Partial Public Class ArenaVariableListForm
             If Me.VarListGrid.DataSource Is Nothing Then Return
 
             Dim drow As DataRow
-            Dim grow As DecisionVariable
+            Dim rowVar As DecisionVariable
             For Each drow In m_GridData.Rows
-                grow = drow(Me.TagColumn)
+                rowVar = drow(Me.TagColumn)
 
                 ' If variable already exists, select it in grid
-                If grow Is var Then
+                If rowVar Is var Then
                     SelectVariable(var)
                     Exit Sub
                 End If
@@ -322,10 +322,10 @@ Partial Public Class ArenaVariableListForm
     Private Sub ArenaVariableListForm_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
         Try
             Dim drow As DataRow
-            Dim grow As DecisionVariable
+            Dim rowVar As DecisionVariable
             For Each drow In m_GridData.Rows
-                grow = CType(drow(Me.TagColumn), DecisionVariable)
-                drow(Me.IncludeColumn) = grow.Included
+                rowVar = CType(drow(Me.TagColumn), DecisionVariable)
+                drow(Me.IncludeColumn) = rowVar.Included
             Next
         Catch ex As Exception
             OptQuestEx.ShowException(ex)

@@ -28,29 +28,29 @@ Public Class DisplayOneSolutionForm
 
     Private Sub FillForm(ByVal problem As ProblemDefinition, ByVal rank As Integer, ByVal sol As COptQuestSolution)
         Try
-            Dim names As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
+            Dim rm As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
             m_GridData = New DataTable("Solution")
-            m_GridData.Columns.Add(names.GetString("STR_TYPE"), GetType(String))
-            m_GridData.Columns.Add(names.GetString("STR_NAME"), GetType(String))
-            m_GridData.Columns.Add(names.GetString("STR_VALUE"), GetType(String))
+            m_GridData.Columns.Add(rm.GetString("STR_TYPE"), GetType(String))
+            m_GridData.Columns.Add(rm.GetString("STR_NAME"), GetType(String))
+            m_GridData.Columns.Add(rm.GetString("STR_VALUE"), GetType(String))
 
-            m_GridData.Rows.Add(names.GetString("STR_OBJECTIVE"), problem.ActiveObjective.Name, sol.GetObjectiveValue().ToString())
+            m_GridData.Rows.Add(rm.GetString("STR_OBJECTIVE"), problem.ActiveObjective.Name, sol.GetObjectiveValue().ToString())
             For Each var As DecisionVariable In problem.DecisionVars
-                If var.Included Then m_GridData.Rows.Add(names.GetString("STR_CONTROL"), var.Name, sol.GetVariableValue(var.OptQuestVar).ToString())
+                If var.Included Then m_GridData.Rows.Add(rm.GetString("STR_CONTROL"), var.Name, sol.GetVariableValue(var.OptQuestVar).ToString())
             Next
             For Each resp As OutputVariable In problem.OutputVars
-                If resp.Included Then m_GridData.Rows.Add(names.GetString("STR_RESPONSE"), resp.Name, sol.GetVariableValue(resp.OptQuestVar).ToString())
+                If resp.Included Then m_GridData.Rows.Add(rm.GetString("STR_RESPONSE"), resp.Name, sol.GetVariableValue(resp.OptQuestVar).ToString())
             Next
             Dim feasible As Boolean = True
             For Each c As Constraint In problem.Constraints
                 If c.Included Then
                     Dim ok As Boolean = sol.IsFeasible(c.OptQuestConstraint)
                     feasible = feasible AndAlso ok
-                    m_GridData.Rows.Add(names.GetString("STR_CONSTRAINT"), c.Name, names.GetString(IIf(ok, "STR_CONSFEASIBLE", "STR_CONSINFEASIBLE")))
+                    m_GridData.Rows.Add(rm.GetString("STR_CONSTRAINT"), c.Name, rm.GetString(IIf(ok, "STR_CONSFEASIBLE", "STR_CONSINFEASIBLE")))
                 End If
             Next
 
-            LabelTitle.Text = String.Format(names.GetString("STR_TITLE"), rank, sol.GetIteration(), names.GetString(IIf(feasible, "STR_FEASIBLE", "STR_INFEASIBLE")))
+            LabelTitle.Text = String.Format(rm.GetString("STR_TITLE"), rank, sol.GetIteration(), rm.GetString(IIf(feasible, "STR_FEASIBLE", "STR_INFEASIBLE")))
             SolutionGrid.DataSource = m_GridData
             Grid.ColumnAutoSize(SolutionGrid)
         Catch ex As Exception

@@ -42,13 +42,13 @@ Public Class EfficientFrontierForm
     ''' </summary>
     Public Sub SetDisplays()
         Try
-            Dim names As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
-            LabelTitle.Text = names.GetString("STR_TITLE")
+            Dim rm As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
+            LabelTitle.Text = rm.GetString("STR_TITLE")
             m_GridData = New DataTable("EfficientFrontier")
-            m_GridData.Columns.Add(names.GetString("STR_POINT"), GetType(Integer))
-            m_GridData.Columns.Add(names.GetString("STR_BOUND"), GetType(String))
-            m_GridData.Columns.Add(names.GetString("STR_OBJECTIVE"), GetType(Double))
-            m_GridData.Columns.Add(names.GetString("STR_FEASIBLE"), GetType(String))
+            m_GridData.Columns.Add(rm.GetString("STR_POINT"), GetType(Integer))
+            m_GridData.Columns.Add(rm.GetString("STR_BOUND"), GetType(String))
+            m_GridData.Columns.Add(rm.GetString("STR_OBJECTIVE"), GetType(Double))
+            m_GridData.Columns.Add(rm.GetString("STR_FEASIBLE"), GetType(String))
             For Each c As Constraint In m_Problem.Constraints
                 If c.Included AndAlso c.OptQuestConstraint Is m_Problem.VaryingBoundsConstraint Then
                     LblConstraint.Text = c.Name & ":  " & c.Expression
@@ -72,13 +72,13 @@ Public Class EfficientFrontierForm
     ''' </summary>
     Private Sub AddPoint()
         Try
-            Dim names As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
+            Dim rm As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
             Dim best As COptQuestSolution = m_opt.GetBestSolution()
             m_point += 1
             If best Is Nothing Then Return
             Dim row As DataRow = m_GridData.Rows(m_point - 1)
             row.Item(2) = best.GetObjectiveValue()
-            row.Item(3) = names.GetString(IIf(m_opt.IsBestFeasible(), "STR_YES", "STR_NO"))
+            row.Item(3) = rm.GetString(IIf(m_opt.IsBestFeasible(), "STR_YES", "STR_NO"))
             Grid.ColumnAutoSize(EFGrid)
         Catch ex As Exception
             OptQuestEx.ShowException(ex)

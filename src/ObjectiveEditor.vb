@@ -26,8 +26,8 @@ Public Class ObjectiveEditor
             rm = New Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
 
             'Tree Nodes
-            TreeView1.Nodes(0).Text = rm.GetString("STR_VARIABLENODE")
-            TreeView1.Nodes(1).Text = rm.GetString("STR_OUTPUTNODE")
+            TreeView1.Nodes(VARIABLENODE).Text = rm.GetString("STR_VARIABLENODE")
+            TreeView1.Nodes(OUTPUTSNODE).Text = rm.GetString("STR_OUTPUTNODE")
 
             'Buttons
             SumAllBtn.Text = rm.GetString("STR_SUMALLVARS")
@@ -78,8 +78,7 @@ Public Class ObjectiveEditor
 
             ' Validates a copy, so m_objective stays unchanged until Save.
             CheckExpression()
-            Dim i As Integer = ExprTxt.Text.Length
-            ExprTxt.SelectionStart = i
+            ExprTxt.SelectionStart = ExprTxt.Text.Length
 
         Catch ex As Exception
             ShowException(ex)
@@ -118,7 +117,7 @@ Public Class ObjectiveEditor
 
     Protected Overrides Sub CheckExpression()
 
-        Dim constr As Objective = Nothing
+        Dim candidate As Objective = Nothing
         Dim myform As ExplorerForm
 
         myform = CType(MdiParent, ExplorerForm)
@@ -127,22 +126,20 @@ Public Class ObjectiveEditor
             Return
         End If
 
-        Dim rwChanged As Boolean = True
-
         Try
 
             ' A throwaway Objective carries the form's values, so validation never touches the
             ' edited one.
-            constr = New Objective
-            constr.Name = ConstraintName
-            constr.Description = Description
-            constr.Expression = Expression
-            constr.Maximize = MaximizeBtn.Checked
-            constr.NewObjective = False
+            candidate = New Objective
+            candidate.Name = ConstraintName
+            candidate.Description = Description
+            candidate.Expression = Expression
+            candidate.Maximize = MaximizeBtn.Checked
+            candidate.NewObjective = False
 
-            If constr.Expression.Length = 0 Then
-                constr.ValidExpression = False
-                constr.LinearExpression = False
+            If candidate.Expression.Length = 0 Then
+                candidate.ValidExpression = False
+                candidate.LinearExpression = False
                 ' An empty expression exits here, before any validation call.
                 Return
             End If
@@ -154,7 +151,7 @@ Public Class ObjectiveEditor
         Cursor = Cursors.WaitCursor
 
         Try
-            m_problem.ValidateObjective(constr)
+            m_problem.ValidateObjective(candidate)
             ErrProvider.SetError(ExprTxt, "")
 
         Catch ex As COptQuestException

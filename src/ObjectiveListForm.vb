@@ -88,33 +88,33 @@ Public Class ObjectiveListForm
     Protected Overridable Sub CreateObjectiveDataTable()
         Try
 
-            Dim names As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
+            Dim rm As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
 
             Dim newDataColumn As DataColumn
 
             m_GridData = New DataTable("ObjectiveList")
 
-            newDataColumn = New DataColumn(names.GetString("STR_SELECT"), _
+            newDataColumn = New DataColumn(rm.GetString("STR_SELECT"), _
                                 Type.GetType("System.Boolean"))
             m_GridData.Columns.Add(newDataColumn)
 
-            newDataColumn = New DataColumn(names.GetString("STR_NAME"), _
+            newDataColumn = New DataColumn(rm.GetString("STR_NAME"), _
                                 Type.GetType("System.String"))
             m_GridData.Columns.Add(newDataColumn)
 
-            newDataColumn = New DataColumn(names.GetString("STR_LINEAR"), _
+            newDataColumn = New DataColumn(rm.GetString("STR_LINEAR"), _
                                 Type.GetType("System.String"))
             m_GridData.Columns.Add(newDataColumn)
 
-            newDataColumn = New DataColumn(names.GetString("STR_GOAL"), _
+            newDataColumn = New DataColumn(rm.GetString("STR_GOAL"), _
                                 Type.GetType("System.String"))
             m_GridData.Columns.Add(newDataColumn)
 
-            newDataColumn = New DataColumn(names.GetString("STR_DESCR"), _
+            newDataColumn = New DataColumn(rm.GetString("STR_DESCR"), _
                                 Type.GetType("System.String"))
             m_GridData.Columns.Add(newDataColumn)
 
-            newDataColumn = New DataColumn(names.GetString("STR_EXPRESSION"), _
+            newDataColumn = New DataColumn(rm.GetString("STR_EXPRESSION"), _
                                 Type.GetType("System.String"))
             m_GridData.Columns.Add(newDataColumn)
 
@@ -143,22 +143,22 @@ Public Class ObjectiveListForm
     End Sub
 
     Protected Overridable Sub FillRow(ByVal row As DataRow, ByVal obj As Objective)
-        Dim names As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
+        Dim rm As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
 
         Try
             row.Item(SelectColumn) = obj.Active
             row.Item(NameColumn) = obj.Name
 
             If obj.LinearExpression Then
-                row.Item(LinearColumn) = names.GetString("STR_LINEAR")
+                row.Item(LinearColumn) = rm.GetString("STR_LINEAR")
             Else
-                row.Item(LinearColumn) = names.GetString("STR_NONLINEAR")
+                row.Item(LinearColumn) = rm.GetString("STR_NONLINEAR")
             End If
 
             If obj.Maximize Then
-                row.Item(GoalColumn) = names.GetString("STR_MAX")
+                row.Item(GoalColumn) = rm.GetString("STR_MAX")
             Else
-                row.Item(GoalColumn) = names.GetString("STR_MIN")
+                row.Item(GoalColumn) = rm.GetString("STR_MIN")
             End If
 
             row.Item(DescrColumn) = obj.Description
@@ -453,9 +453,9 @@ Public Class ObjectiveListForm
 
                 If selected Then
                     If Not obj.ValidExpression Then
-                        Dim names As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
+                        Dim rm As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
                         ErrorProvider1.SetError( _
-                            ObjectiveListGrid, names.GetString("STR_ERRORINEXP"))
+                            ObjectiveListGrid, rm.GetString("STR_ERRORINEXP"))
                         ' One message covers the whole grid, so the first bad row is enough.
                         Exit For
                     End If
@@ -483,16 +483,16 @@ Public Class ObjectiveListForm
     ''' The Add button stays enabled; Modify and Delete need at least one row.
     ''' </summary>
     Private Sub EnableButtons()
-        Dim setValue As Boolean = True
+        Dim hasRows As Boolean = True
 
         'Determine if there are any rows in the datatable
         If m_GridData Is Nothing Then
-            setValue = False
+            hasRows = False
         ElseIf m_GridData.Rows.Count = 0 Then
-            setValue = False
+            hasRows = False
         End If
-        Me.ModifyBtn.Enabled = setValue
-        Me.DeleteBtn.Enabled = setValue
+        Me.ModifyBtn.Enabled = hasRows
+        Me.DeleteBtn.Enabled = hasRows
     End Sub
 
     Private Sub ObjectiveListForm_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated

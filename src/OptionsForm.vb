@@ -298,15 +298,15 @@ Partial Public Class OptionsForm
     ''' </summary>
     Private Sub OptionsForm_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         Dim explorer As ExplorerForm = CType(MdiParent, ExplorerForm)
-        Dim userSolDescriptors As Integer = explorer.OptProblem.NumUserSolutions
+        Dim userSolutionCount As Integer = explorer.OptProblem.NumUserSolutions
         ' With no user solutions the option is unchecked here, which fires
         ' ChkSuggestedSols_CheckedChanged and unlocks the stop options.
-        If userSolDescriptors = 0 Then
+        If userSolutionCount = 0 Then
             ChkSuggestedSols.Checked = False
             ChkSuggestedSols.Enabled = False
         Else
             ChkSuggestedSols.Enabled = True
-            ChkSuggestedSols.Text = "Run only suggested solutions (" & userSolDescriptors.ToString & ")"
+            ChkSuggestedSols.Text = "Run only suggested solutions (" & userSolutionCount.ToString & ")"
         End If
         CheckOptions()
         Me.Refresh()

@@ -33,9 +33,9 @@ Public Class PostOptimizationForm
     End Property
 
     Protected Overridable Sub InitForm()
-        Dim names As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
-        LabelTitle.Text = names.GetString("STR_TITLE")
-        LblMore.Text = names.GetString("STR_MORE")
+        Dim rm As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
+        LabelTitle.Text = rm.GetString("STR_TITLE")
+        LblMore.Text = rm.GetString("STR_MORE")
     End Sub
 
     ''' <summary>
@@ -44,12 +44,12 @@ Public Class PostOptimizationForm
     ''' </summary>
     Public Sub RefreshBestSolutions()
         Try
-            Dim names As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
+            Dim rm As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
             m_GridData = New DataTable("BestSolutions")
-            m_GridData.Columns.Add(names.GetString("STR_RANK"), GetType(Integer))
-            m_GridData.Columns.Add(names.GetString("STR_ITERATION"), GetType(Integer))
-            m_GridData.Columns.Add(names.GetString("STR_OBJECTIVE"), GetType(Double))
-            m_GridData.Columns.Add(names.GetString("STR_FEASIBLE"), GetType(String))
+            m_GridData.Columns.Add(rm.GetString("STR_RANK"), GetType(Integer))
+            m_GridData.Columns.Add(rm.GetString("STR_ITERATION"), GetType(Integer))
+            m_GridData.Columns.Add(rm.GetString("STR_OBJECTIVE"), GetType(Double))
+            m_GridData.Columns.Add(rm.GetString("STR_FEASIBLE"), GetType(String))
             For Each var As DecisionVariable In m_Problem.DecisionVars
                 If var.Included Then m_GridData.Columns.Add(var.Name, GetType(Double))
             Next
@@ -65,7 +65,7 @@ Public Class PostOptimizationForm
                 row.Item(0) = rank
                 row.Item(1) = sol.GetIteration()
                 row.Item(2) = sol.GetObjectiveValue()
-                row.Item(3) = names.GetString(IIf(feasible, "STR_YES", "STR_NO"))
+                row.Item(3) = rm.GetString(IIf(feasible, "STR_YES", "STR_NO"))
                 Dim col As Integer = 4
                 For Each var As DecisionVariable In m_Problem.DecisionVars
                     If var.Included Then

@@ -22,14 +22,14 @@ Public MustInherit Class RefineProgressForm
         MdiParent = parent
         m_opt = opt
         Try
-            Dim names As New ResourceManager(MyStrings, Me.GetType().Assembly)
-            LabelTitle.Text = names.GetString("STR_TITLE")
+            Dim rm As New ResourceManager(MyStrings, Me.GetType().Assembly)
+            LabelTitle.Text = rm.GetString("STR_TITLE")
             m_GridData = New DataTable("RefinedSolutions")
-            m_GridData.Columns.Add(names.GetString("STR_RANK"), GetType(Integer))
-            m_GridData.Columns.Add(names.GetString("STR_ITERATION"), GetType(Integer))
-            m_GridData.Columns.Add(names.GetString("STR_REPLICATIONS"), GetType(Integer))
-            m_GridData.Columns.Add(names.GetString("STR_OBJECTIVE"), GetType(Double))
-            m_GridData.Columns.Add(names.GetString("STR_STDDEV"), GetType(Double))
+            m_GridData.Columns.Add(rm.GetString("STR_RANK"), GetType(Integer))
+            m_GridData.Columns.Add(rm.GetString("STR_ITERATION"), GetType(Integer))
+            m_GridData.Columns.Add(rm.GetString("STR_REPLICATIONS"), GetType(Integer))
+            m_GridData.Columns.Add(rm.GetString("STR_OBJECTIVE"), GetType(Double))
+            m_GridData.Columns.Add(rm.GetString("STR_STDDEV"), GetType(Double))
             For rank As Integer = 1 To numSolutions
                 Dim sol As COptQuestSolution = opt.GetNthBestSolution(rank)
                 If sol Is Nothing Then Exit For
@@ -56,12 +56,12 @@ Public MustInherit Class RefineProgressForm
     ''' </summary>
     Protected Sub DisplayReplication()
         Try
-            Dim names As New ResourceManager(MyStrings, Me.GetType().Assembly)
+            Dim rm As New ResourceManager(MyStrings, Me.GetType().Assembly)
             Dim cur As COptQuestSolution = m_opt.GetCurrentSolution()
             For Each row As DataRow In m_GridData.Rows
                 If CInt(row.Item(1)) = cur.GetIteration() Then FillRow(row, cur)
             Next
-            LblStatus.Text = String.Format(names.GetString("STR_RUNNING"), cur.GetIteration(), cur.GetReplication())
+            LblStatus.Text = String.Format(rm.GetString("STR_RUNNING"), cur.GetIteration(), cur.GetReplication())
             Update()
         Catch ex As Exception
             OptQuestEx.ShowException(ex)
@@ -73,9 +73,9 @@ Public MustInherit Class RefineProgressForm
     ''' </summary>
     Protected Sub DisplayComplete()
         Try
-            Dim names As New ResourceManager(MyStrings, Me.GetType().Assembly)
+            Dim rm As New ResourceManager(MyStrings, Me.GetType().Assembly)
             Dim best As COptQuestSolution = m_opt.GetBestSolution()
-            LblStatus.Text = String.Format(names.GetString("STR_COMPLETE"), best.GetIteration(), best.GetObjectiveValue())
+            LblStatus.Text = String.Format(rm.GetString("STR_COMPLETE"), best.GetIteration(), best.GetObjectiveValue())
         Catch ex As Exception
             OptQuestEx.ShowException(ex)
         End Try

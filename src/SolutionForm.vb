@@ -45,19 +45,19 @@ Public Class SolutionForm
 
     Private Sub CreateDataTable()
         Try
-            Dim names As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
-            LabelTitle.Text = names.GetString("STR_TITLE")
-            LblStatus.Text = names.GetString("STR_STATUS")
-            LblIterations.Text = names.GetString("STR_ITERATIONS")
-            LblCurrent.Text = names.GetString("STR_CURRENT")
-            LblReplication.Text = names.GetString("STR_REPLICATION")
-            LblBest.Text = names.GetString("STR_BEST")
-            LblFeasible.Text = names.GetString("STR_BESTFEASIBLE")
-            BestGrid.Caption = names.GetString("STR_GRIDCAPTION")
+            Dim rm As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
+            LabelTitle.Text = rm.GetString("STR_TITLE")
+            LblStatus.Text = rm.GetString("STR_STATUS")
+            LblIterations.Text = rm.GetString("STR_ITERATIONS")
+            LblCurrent.Text = rm.GetString("STR_CURRENT")
+            LblReplication.Text = rm.GetString("STR_REPLICATION")
+            LblBest.Text = rm.GetString("STR_BEST")
+            LblFeasible.Text = rm.GetString("STR_BESTFEASIBLE")
+            BestGrid.Caption = rm.GetString("STR_GRIDCAPTION")
 
             m_GridData = New DataTable("ImprovedSolutions")
-            m_GridData.Columns.Add(names.GetString("STR_ITERATION"), GetType(Integer))
-            m_GridData.Columns.Add(names.GetString("STR_OBJECTIVE"), GetType(Double))
+            m_GridData.Columns.Add(rm.GetString("STR_ITERATION"), GetType(Integer))
+            m_GridData.Columns.Add(rm.GetString("STR_OBJECTIVE"), GetType(Double))
             For Each var As DecisionVariable In OptProblem.DecisionVars
                 If var.Included Then m_GridData.Columns.Add(var.Name, GetType(Double))
             Next
@@ -75,13 +75,13 @@ Public Class SolutionForm
     ''' </summary>
     Private Sub DisplayStatus()
         Try
-            Dim names As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
+            Dim rm As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
             Dim cur As COptQuestSolution = m_opt.GetCurrentSolution()
             Dim best As COptQuestSolution = m_opt.GetBestSolution()
 
-            TextStatus.Text = names.GetString("STR_" & m_opt.OptimizationState.ToString())
+            TextStatus.Text = rm.GetString("STR_" & m_opt.OptimizationState.ToString())
             If m_opt.OptimizationState = Optimization.OptState.OPT_COMPLETE Then
-                If m_opt.UserStoppedOpt Then TextStatus.Text = names.GetString("STR_STOPPED")
+                If m_opt.UserStoppedOpt Then TextStatus.Text = rm.GetString("STR_STOPPED")
                 If m_opt.TerminationText <> "" Then TextStatus.Text = m_opt.TerminationText
             End If
             TextIterations.Text = Math.Max(0, m_opt.GetNumberofCompletedIterations()).ToString()
@@ -91,7 +91,7 @@ Public Class SolutionForm
             End If
             If Not best Is Nothing Then
                 TextBest.Text = best.GetObjectiveValue().ToString()
-                TextFeasible.Text = names.GetString(IIf(m_opt.IsBestFeasible(), "STR_FEASIBLE", "STR_INFEASIBLE"))
+                TextFeasible.Text = rm.GetString(IIf(m_opt.IsBestFeasible(), "STR_FEASIBLE", "STR_INFEASIBLE"))
             End If
             Update()
         Catch ex As Exception

@@ -76,44 +76,44 @@ Public Class StartUpForm
         ' A Nothing entry throws on Length; the message is shown and the remaining slots are left
         ' as they are.
         Try
-            Dim clsFileName As String
+            Dim recentFileName As String
 
-            clsFileName = RecentFileClass.RecentFile1
-            If clsFileName.Length > 0 Then
-                Dim file As New System.IO.FileInfo(clsFileName)
+            recentFileName = RecentFileClass.RecentFile1
+            If recentFileName.Length > 0 Then
+                Dim file As New System.IO.FileInfo(recentFileName)
                 If file.Exists Then
-                    LinkFile1.Text = clsFileName
+                    LinkFile1.Text = recentFileName
                 End If
             Else
                 GroupRecent.Hide()
             End If
 
 
-            clsFileName = RecentFileClass.RecentFile2
-            If clsFileName.Length > 0 Then
-                Dim file As New System.IO.FileInfo(clsFileName)
+            recentFileName = RecentFileClass.RecentFile2
+            If recentFileName.Length > 0 Then
+                Dim file As New System.IO.FileInfo(recentFileName)
                 If file.Exists Then
-                    LinkFile2.Text = clsFileName
+                    LinkFile2.Text = recentFileName
                 End If
             Else
                 LinkFile2.Hide()
             End If
 
-            clsFileName = RecentFileClass.RecentFile3
-            If clsFileName.Length > 0 Then
-                Dim file As New System.IO.FileInfo(clsFileName)
+            recentFileName = RecentFileClass.RecentFile3
+            If recentFileName.Length > 0 Then
+                Dim file As New System.IO.FileInfo(recentFileName)
                 If file.Exists Then
-                    LinkFile3.Text = clsFileName
+                    LinkFile3.Text = recentFileName
                 End If
             Else
                 LinkFile3.Hide()
             End If
 
-            clsFileName = RecentFileClass.RecentFile4
-            If clsFileName.Length > 0 Then
-                Dim file As New System.IO.FileInfo(clsFileName)
+            recentFileName = RecentFileClass.RecentFile4
+            If recentFileName.Length > 0 Then
+                Dim file As New System.IO.FileInfo(recentFileName)
                 If file.Exists Then
-                    LinkFile4.Text = clsFileName
+                    LinkFile4.Text = recentFileName
                 End If
             Else
                 LinkFile4.Hide()

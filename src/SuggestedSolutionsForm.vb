@@ -79,7 +79,7 @@ Public Class SuggestedSolutionsForm
     ''' </summary>
     Protected Sub CreateSolutionDataTable()
         Try
-            Dim names As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
+            Dim rm As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
             Dim sols As New ArrayList
 
             If Not m_GridData Is Nothing Then
@@ -90,9 +90,9 @@ Public Class SuggestedSolutionsForm
             End If
 
             m_GridData = New DataTable("SuggestedSolutionList")
-            m_GridData.Columns.Add(names.GetString("STR_INCLUDED"), GetType(Boolean))
-            m_GridData.Columns.Add(names.GetString("STR_NAME"), GetType(String))
-            m_GridData.Columns.Add(names.GetString("STR_FEASIBILITY"), GetType(String))
+            m_GridData.Columns.Add(rm.GetString("STR_INCLUDED"), GetType(Boolean))
+            m_GridData.Columns.Add(rm.GetString("STR_NAME"), GetType(String))
+            m_GridData.Columns.Add(rm.GetString("STR_FEASIBILITY"), GetType(String))
             m_GridData.Columns.Add("Internal Tag", GetType(Object))
             For Each var As DecisionVariable In IncludedVars()
                 m_GridData.Columns.Add(var.Name, GetType(Double))
@@ -124,12 +124,12 @@ Public Class SuggestedSolutionsForm
     End Sub
 
     Protected Sub FillRow(ByVal row As DataRow, ByVal sol As SuggestedSolution)
-        Dim names As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
+        Dim rm As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
 
         Try
             row.Item(IncludeColumn) = sol.Included
             row.Item(NameColumn) = sol.Name
-            row.Item(FeasibleColumn) = names.GetString("STR_" & sol.ConstraintFeasible.ToString())
+            row.Item(FeasibleColumn) = rm.GetString("STR_" & sol.ConstraintFeasible.ToString())
             row.Item(TagColumn) = sol
             Dim col As Integer = TagColumn + 1
             For Each var As DecisionVariable In IncludedVars()
@@ -231,8 +231,8 @@ Public Class SuggestedSolutionsForm
     End Function
 
     Private Sub SuggestedSolutionsForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim names As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
-        LabelTitle.Text = names.GetString("STR_TITLE")
+        Dim rm As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
+        LabelTitle.Text = rm.GetString("STR_TITLE")
         EnableButtons()
         Dim parent As ExplorerForm = MdiParent
         ResizeForm(parent.ChildSize)
@@ -287,12 +287,12 @@ Public Class SuggestedSolutionsForm
     ''' </summary>
     Private Sub SetErrorProvider()
         Try
-            Dim names As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
+            Dim rm As New System.Resources.ResourceManager(MyStrings, Me.GetType().Assembly)
             ErrorProvider1.SetIconAlignment(SolutionListGrid, System.Windows.Forms.ErrorIconAlignment.TopLeft)
             ErrorProvider1.SetError(SolutionListGrid, "")
             For Each row As DataRow In m_GridData.Rows
                 If System.Convert.ToBoolean(row.Item(IncludeColumn)) AndAlso Not CType(row.Item(TagColumn), SuggestedSolution).Valid Then
-                    ErrorProvider1.SetError(SolutionListGrid, names.GetString("STR_INVALIDSOL"))
+                    ErrorProvider1.SetError(SolutionListGrid, rm.GetString("STR_INVALIDSOL"))
                     Exit For
                 End If
             Next
@@ -314,9 +314,9 @@ Public Class SuggestedSolutionsForm
     ''' The Add button stays enabled; Modify and Delete need at least one row.
     ''' </summary>
     Private Sub EnableButtons()
-        Dim setValue As Boolean = Not m_GridData Is Nothing AndAlso m_GridData.Rows.Count > 0
-        ModifyBtn.Enabled = setValue
-        DeleteBtn.Enabled = setValue
+        Dim hasRows As Boolean = Not m_GridData Is Nothing AndAlso m_GridData.Rows.Count > 0
+        ModifyBtn.Enabled = hasRows
+        DeleteBtn.Enabled = hasRows
     End Sub
 
     ''' <summary>

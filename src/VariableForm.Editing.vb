@@ -165,15 +165,15 @@ Partial Public Class VariableForm : Inherits System.Windows.Forms.Form
         End If
         If Me.DiscreteRadio.Checked = True Then
             'Suggested value must be a whole number of steps from the low bound
-            Dim tempDouble As New OQDouble((Me.SuggestedValue - Me.LowerBound) Mod Me.DiscreteStepSize)
+            Dim stepRemainder As New OQDouble((Me.SuggestedValue - Me.LowerBound) Mod Me.DiscreteStepSize)
             ' Exiting here skips only STR_BADSUGG2; any STR_BADSUGG set above stays in place.
-            If tempDouble.EQ(0) = True Then Exit Sub
+            If stepRemainder.EQ(0) = True Then Exit Sub
             If Me.DiscreteStepSize < 1 Then
                 ' For steps below 1 the remainder is retried on values scaled by 1000, because
                 ' Double Mod leaves a remainder for values that look exact. For example, 0.3
                 ' Mod 0.1 comes out just under 0.1, while 300 Mod 100 is 0.
-                tempDouble = New OQDouble(((Me.SuggestedValue * 1000) - (Me.LowerBound * 1000)) Mod (Me.DiscreteStepSize * 1000))
-                If tempDouble.EQ(0) = True Then Exit Sub
+                stepRemainder = New OQDouble(((Me.SuggestedValue * 1000) - (Me.LowerBound * 1000)) Mod (Me.DiscreteStepSize * 1000))
+                If stepRemainder.EQ(0) = True Then Exit Sub
             End If
             ' ErrorProvider keeps one message per control, so this replaces STR_BADSUGG when
             ' the value is both out of range and off-step.
@@ -361,15 +361,15 @@ Partial Public Class VariableForm : Inherits System.Windows.Forms.Form
             Else
                 ' Every type other than Continuous and Discrete is shown as an integer. CInt
                 ' rounds halves to even, so a bound of 2.5 shows as 2 and 3.5 as 4.
-                CType(NumericLowBound, C1TextBox).Value = CInt(IntegerLowerBound)
+                CType(NumericLowBound, C1TextBox).Value = IntegerLowerBound
                 NumericLowBound.DataType = GetType(Integer)
                 NumericLowBound.FormatType = CType(10, FormatTypeEnum)
 
-                CType(NumericSugg, C1TextBox).Value = CInt(IntegerSuggestedValue)
+                CType(NumericSugg, C1TextBox).Value = IntegerSuggestedValue
                 NumericSugg.DataType = GetType(Integer)
                 NumericSugg.FormatType = CType(10, FormatTypeEnum)
 
-                CType(NumericHighBound, C1TextBox).Value = CInt(IntegerUpperBound)
+                CType(NumericHighBound, C1TextBox).Value = IntegerUpperBound
                 NumericHighBound.DataType = GetType(Integer)
                 NumericHighBound.FormatType = CType(10, FormatTypeEnum)
             End If

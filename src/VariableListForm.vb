@@ -396,7 +396,7 @@ Public Class VariableListForm
     ''' <param name="var">Variable to be selected</param>
     Protected Sub SelectVariable(ByVal [var] As DecisionVariable)
 
-        Dim tempVar As DecisionVariable
+        Dim rowVar As DecisionVariable
         Dim Idx As Integer
 
         Try
@@ -409,8 +409,8 @@ Public Class VariableListForm
 
             For Idx = 0 To m_GridData.Rows.Count - 1
 
-                tempVar = CType(VarListGrid.Columns(TagColumn).CellValue(Idx), DecisionVariable)
-                If tempVar Is [var] Then
+                rowVar = CType(VarListGrid.Columns(TagColumn).CellValue(Idx), DecisionVariable)
+                If rowVar Is [var] Then
 
                     ' Select the row
                     VarListGrid.SelectedRows.Add(Idx)
@@ -624,17 +624,17 @@ Public Class VariableListForm
     Protected Sub SelectAllVariables()
 
         Dim Idx As Integer
-        Dim tempVar As DecisionVariable
+        Dim rowVar As DecisionVariable
 
         Try
 
             For Idx = 0 To m_GridData.Rows.Count - 1
 
                 ' Get the variable from the grid
-                tempVar = CType(m_GridData.Rows(Idx).Item(TagColumn), DecisionVariable)
+                rowVar = CType(m_GridData.Rows(Idx).Item(TagColumn), DecisionVariable)
 
                 ' Only select the variable if it can be seleccted
-                If tempVar.AllowInclude Then
+                If rowVar.AllowInclude Then
                     ' Select the row
                     m_GridData.Rows(Idx).Item(IncludeColumn) = True
                 End If
@@ -656,17 +656,17 @@ Public Class VariableListForm
     Protected Overridable Sub ClearAllVariables()
 
         Dim Idx As Integer
-        Dim tempVar As DecisionVariable
+        Dim rowVar As DecisionVariable
 
         Try
 
             For Idx = 0 To m_GridData.Rows.Count - 1
 
                 ' Get the variable from the grid
-                tempVar = CType(m_GridData.Rows(Idx).Item(TagColumn), DecisionVariable)
+                rowVar = CType(m_GridData.Rows(Idx).Item(TagColumn), DecisionVariable)
 
                 ' Only clear the variable if its selection can be changed
-                If tempVar.AllowInclude Then
+                If rowVar.AllowInclude Then
                     ' Clear the selection
                     m_GridData.Rows(Idx).Item(IncludeColumn) = False
                 End If
@@ -776,7 +776,7 @@ Public Class VariableListForm
 
         Dim Idx As Integer
         Dim Row As DataRow
-        Dim tempVar As DecisionVariable
+        Dim rowVar As DecisionVariable
         Dim Res As System.Resources.ResourceManager
 
         Try
@@ -789,9 +789,9 @@ Public Class VariableListForm
             For Idx = 0 To m_GridData.Rows.Count - 1
 
                 Row = m_GridData.Rows(Idx)
-                tempVar = CType(Row.Item(TagColumn), DecisionVariable)
+                rowVar = CType(Row.Item(TagColumn), DecisionVariable)
 
-                If Not tempVar.Valid Then
+                If Not rowVar.Valid Then
 
                     Res = New System.Resources.ResourceManager(Me.MyStrings, Me.GetType.Assembly)
                     ErrorProvider1.SetError(Me.VarListGrid, Res.GetString("STR_ERRORINVAR"))
@@ -954,11 +954,6 @@ Public Class VariableListForm
     ''' Handle row changes in the spreadsheet
     ''' </summary>
     Private Sub VarListGrid_RowColChange(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.RowColChangeEventArgs) Handles VarListGrid.RowColChange
-
-        Dim temp As Integer
-
-        temp = 1
-
     End Sub
 
 
