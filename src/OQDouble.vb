@@ -176,10 +176,8 @@
 		''' </summary>
 		Public Function RoundToNPlaces(ByVal n As Integer) As Double
 			Dim formatString As String = "F" + n.ToString
-			Dim retval As Double
 			Dim str As String = Me.m_Value.ToString(formatString)
-			retval = Convert.ToDouble(str)
-			Return retval
+			Return Convert.ToDouble(str)
 		End Function
 
 		REM ' ====================================================================

@@ -1,7 +1,7 @@
 Imports System.Linq
 Imports System.Reflection
 
-''' <summary>The main window (ArenaExplorerForm) as Main starts it: menus, toolbar, tree, start-up page and the file jobs.</summary>
+''' <summary>The main window (ArenaExplorerForm) as Main starts it: menus, toolbar, tree, start-up page and the file commands.</summary>
 Public Class MainWindowTests
 
     Private Shared Function Texts(ByVal nodes As TreeNodeCollection) As String()
