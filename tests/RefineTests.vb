@@ -58,7 +58,8 @@ Public Class RefineTests
     <Fact>
     Public Sub RankAndSelectAmongTheFiveBestPutsTheSelectedBestOnTop_IgnoringALetterInACountBox()
         OnUiThread("Bank.xml", Sub()
-                                   Dim main As ArenaExplorerForm = RunBank(10, "[Customers Served] >= 300")
+                                   Dim main As ArenaExplorerForm = RunBank(150, "[Customers Served] >= 300")
+                                   Dim before As DataRow() = Rows(NodeForm(main, "m_PostOptNodeIndex"))
                                    Dim adv As AdvancedOptimizationForm = Refine(main, "RadioRankSelect")
                                    Dim count As NumericUpDown = Box(adv, "NumRSSolCount")
                                    Dim typing As Control = count.Controls.Cast(Of Control).First(Function(c) TypeOf c Is TextBox)
@@ -91,6 +92,8 @@ Public Class RefineTests
                                    Dim selected As DataRow = compared.OrderBy(Function(r) CDbl(r(3))).First()
                                    Assert.Equal(selected(1), top(1))
                                    Assert.Equal(selected(3), top(2))
+                                   ' A solution left out keeps its fewer replications, and here a lower mean than the selected one.
+                                   Assert.Contains(before.Skip(5), Function(r) CDbl(r(2)) < CDbl(selected(3)))
                                    Assert.Contains("iteration " & CStr(top(1)), CType(GetMember(rs, "LblStatus"), Label).Text)
                                End Sub)
     End Sub

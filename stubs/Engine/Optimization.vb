@@ -272,7 +272,8 @@ Namespace com.qualavan.optquest
         End Sub
 
         ''' <summary>Replicates the best solutions until, with the set probability, the leader is
-        ''' ahead of each other one (allowing the indifference zone), or all reach the maximum.</summary>
+        ''' ahead of each other one (allowing the indifference zone), or all reach the maximum. The
+        ''' compared ones then rank first, until the next run ranks all solutions again.</summary>
         Public Sub RankAndSelect()
             m_stop = False
             m_mode = 2
@@ -290,6 +291,8 @@ Namespace com.qualavan.optquest
                         If m_stop Then Exit For
                     Next
                 Loop
+                cand.Sort(AddressOf Compare)
+                m_ranked = cand.Concat(Ranked().Except(cand)).ToList()
             Finally
                 m_mode = 0
             End Try
